@@ -382,7 +382,7 @@ Public Class TdsConnection
                 Select Case t.Code
                     Case &HA5, &HAD : Return bytes
                     Case &HA7, &HAF : Return Encoding.GetEncoding(1252).GetString(bytes)
-                    Case &HF1 : Return New XmlValue(Encoding.Unicode.GetString(bytes))
+                    Case &HF1 : Return New XmlValue(Encoding.Unicode.GetString(bytes).TrimStart(ChrW(&HFEFF)))
                     Case Else : Return Encoding.Unicode.GetString(bytes)
                 End Select
             Case &H63, &H23, &H22

@@ -237,7 +237,7 @@ Public Module Values
                     If TypeOf v Is XmlValue Then Return v
                     Dim s As String
                     If TypeOf v Is Byte() Then s = BytesToText(CType(v, Byte())) Else s = ToText(v)
-                    s = Regex.Replace(s, "^\s*<\?xml[^>]*\?>", "")
+                    s = Regex.Replace(s.TrimStart(ChrW(&HFEFF)), "^\s*<\?xml[^>]*\?>", "")
                     Call New XmlValue(s).Document()
                     Return New XmlValue(s)
                 Case Else
