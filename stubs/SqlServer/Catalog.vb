@@ -165,7 +165,7 @@ Partial Public Class Engine
                 Next
                 For Each u In db.Items.Where(Function(i) i.Kind = "TYPE")
                     Dim bt As SqlType = If(u.Opt.ContainsKey("BASETYPE"), CType(u.Opt("BASETYPE"), SqlType), SqlType.Parse("sql_variant"))
-                    rows.Add(New Object() {u.Name, CByte(TypeId(bt) Mod 256), u.Id, u.SchemaId, Nothing, CShort(bt.MaxLength), CByte(bt.Precision), CByte(bt.Scale), True, True, u.Opt.ContainsKey("CLR"), u.Opt.ContainsKey("TABLETYPE")})
+                    rows.Add(New Object() {u.Name, CByte(TypeId(bt) Mod 256), u.Id, u.SchemaId, Nothing, CShort(bt.MaxLength), CByte(bt.Precision), CByte(bt.Scale), Not u.Opt.ContainsKey("NOTNULL"), True, u.Opt.ContainsKey("CLR"), u.Opt.ContainsKey("TABLETYPE")})
                 Next
                 Return MakeSet("name s,system_type_id y,user_type_id i,schema_id i,principal_id i,max_length h,precision y,scale y,is_nullable b,is_user_defined b,is_assembly_type b,is_table_type b", rows)
             Case "table_types"
@@ -230,6 +230,8 @@ Partial Public Class Engine
             Case "assemblies"
                 Return MakeSet("name s,principal_id i,assembly_id i,clr_name t,permission_set y,permission_set_desc n,is_visible b,create_date d,modify_date d",
                     db.Items.Where(Function(i) i.Kind = "ASSEMBLY").Select(Function(i) New Object() {i.Name, 1, i.Id, i.Name, CByte(1), "SAFE_ACCESS", True, i.Created, i.Modified}))
+            Case "assembly_files"
+                Return MakeSet("assembly_id i,name s,file_id i,content b2", db.Items.Where(Function(i) i.Kind = "ASSEMBLY").Select(Function(i) New Object() {i.Id, i.Name, 1, i.Opt("CONTENT")}))
             Case "xml_schema_collections"
                 Return MakeSet("xml_collection_id i,schema_id i,principal_id i,name s,create_date d,modify_date d",
                     db.Items.Where(Function(i) i.Kind = "XML SCHEMA COLLECTION").Select(Function(i) New Object() {i.Id, i.SchemaId, Nothing, i.Name, i.Created, i.Modified}))

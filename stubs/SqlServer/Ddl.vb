@@ -174,13 +174,14 @@ Partial Public Class Engine
         Dim pk As New DbObject With {.Kind = "PK", .TypeCode = "PK", .Id = NextObjectId(), .Name = pkName, .SchemaId = t.SchemaId, .ParentId = t.Id, .Db = db}
         db.Objects.Add(pk)
         Dim clustered = Not db.Items.Any(Function(i) i.Kind = "INDEX" AndAlso i.ParentId = t.Id AndAlso i.Opt.ContainsKey("CLUSTERED"))
+        Dim indexId = NextIndexId(t, clustered)
         Dim idx = db.AddItem("INDEX", pkName, NextObjectId(), t.SchemaId)
+        idx.Opt("INDEX_ID") = indexId
         idx.ParentId = t.Id
         idx.Opt("PK") = True
         idx.Opt("UNIQUE") = True
         idx.Opt("PKOBJECT") = pk.Id
         If clustered Then idx.Opt("CLUSTERED") = True
-        idx.Opt("INDEX_ID") = NextIndexId(t, clustered)
         idx.Items = s.KeyColumns
         For Each k In s.KeyColumns
             Dim c = t.Columns.FirstOrDefault(Function(x) Same(x.Name, k))
@@ -247,13 +248,14 @@ Partial Public Class Engine
                     For Each k In s.KeyColumns
                         If Not t.Columns.Any(Function(c) Same(c.Name, k)) Then Throw New SqlError(1911, 16, "Column name '" & k & "' does not exist in the target table or view.")
                     Next
+                    Dim clustered = s.Opt.ContainsKey("CLUSTERED")
+                    Dim indexId = NextIndexId(t, clustered)
                     idx = t.Db.AddItem("INDEX", n.Name, NextObjectId(), t.SchemaId)
+                    idx.Opt("INDEX_ID") = indexId
                     idx.ParentId = t.Id
                     idx.Items = s.KeyColumns
-                    Dim clustered = s.Opt.ContainsKey("CLUSTERED")
                     If clustered Then idx.Opt("CLUSTERED") = True
                     If s.Opt.ContainsKey("UNIQUE") Then idx.Opt("UNIQUE") = True
-                    idx.Opt("INDEX_ID") = NextIndexId(t, clustered)
                 Case "ALTER"
                     If idx Is Nothing AndAlso Not Same(n.Name, "ALL") Then Throw New SqlError(1088, 16, "Cannot find the object """ & n.Name & """ because it does not exist or you do not have permissions.")
                 Case Else
@@ -377,7 +379,7 @@ Partial Public Class Engine
                         o = db.AddItem(s.Kind, n.Name, id, sid)
                     End If
                     o.Modified = DateTime.Now
-                    For Each key In {"DEFAULT_SCHEMA", "LOGIN", "WITHOUT LOGIN", "BASETYPE", "TABLETYPE", "CLR"}
+                    For Each key In {"DEFAULT_SCHEMA", "LOGIN", "WITHOUT LOGIN", "BASETYPE", "TABLETYPE", "CLR", "NOTNULL"}
                         If s.Opt.ContainsKey(key) Then o.Opt(key) = s.Opt(key)
                     Next
                     If s.Opt.ContainsKey("NAME") AndAlso s.Action = "ALTER" Then o.Name = CStr(s.Opt("NAME"))
@@ -392,6 +394,10 @@ Partial Public Class Engine
                     If s.Kind = "XML SCHEMA COLLECTION" Then
                         Dim text = ToText(CType(s.Opt("EXPR"), Expr).Eval(ctx))
                         o.Definition = If(s.Action = "ALTER", o.Definition & text, text)
+                    End If
+                    If s.Kind = "ASSEMBLY" AndAlso s.Opt.ContainsKey("EXPR") Then
+                        Dim content = CType(s.Opt("EXPR"), Expr).Eval(ctx)
+                        o.Opt("CONTENT") = If(TypeOf content Is Byte(), content, Nothing)
                     End If
                     If s.Kind = "SERVICE" AndAlso s.OnName IsNot Nothing Then
                         Dim q = ResolveObject(s.OnName, ctx, False)

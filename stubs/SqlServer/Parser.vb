@@ -618,7 +618,7 @@ Public Class Parser
                 s.Name = ParseObjName()
                 If Accept("FROM") Then
                     s.Opt("BASETYPE") = ParseType()
-                    If Accept("NOT") Then Expect("NULL") Else Accept("NULL")
+                    If Accept("NOT") Then Expect("NULL") : s.Opt("NOTNULL") = True Else Accept("NULL")
                 ElseIf Accept("AS") Then
                     Expect("TABLE")
                     ExpectOp("(")
@@ -671,6 +671,8 @@ Public Class Parser
                 s.Opt("EXPR") = ParseExpr()
             Case "ASSEMBLY"
                 s.Name = ParseObjName()
+                If Accept("AUTHORIZATION") Then Ident()
+                If Accept("FROM") Then s.Opt("EXPR") = ParseExpr()
                 SkipToStatementEnd()
             Case "QUEUE", "SERVICE"
                 s.Name = ParseObjName()
