@@ -363,11 +363,11 @@ Partial Public Class DDLHistoryTool
     ''' redgateProject holds the project path from the last successful compare. It is Nothing before
     ''' the first one.
     ''' </summary>
-    Private Sub bttnOpenRedGateProject_Click(sender As Object, e As EventArgs)
+    Private Sub bttnOpenRedGateProject_Click(sender As Object, e As EventArgs) Handles bttnOpenRedGateProject.Click
         Process.Start(redgateProject)
     End Sub
 
-    Private Sub bttnSyncScript_Click(sender As Object, e As EventArgs)
+    Private Sub bttnSyncScript_Click(sender As Object, e As EventArgs) Handles bttnSyncScript.Click
         Dim f As New CodeViewer
         ' Reads the sync script written by the last successful compare.
         f.Code = System.IO.File.ReadAllText(redgateSyncScript)
@@ -435,7 +435,7 @@ Partial Public Class DDLHistoryTool
     End Sub
 
 
-    Private Sub ComparePreviousToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ComparePreviousToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComparePreviousToolStripMenuItem.Click
         ' All values are read from the first selected row. The grid must have a selected row bound
         ' to a DataRowView with these columns.
         Dim eventID As Integer = CType(CType(Me.gvHistory.SelectedRows(0).DataBoundItem, DataRowView)("EventID"), Integer)
@@ -475,7 +475,7 @@ Partial Public Class DDLHistoryTool
         ctxCopy.Hide()
     End Sub
 
-    Private Sub ComparePreviousToolStripMenuItem_DropDownOpening(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ComparePreviousToolStripMenuItem_DropDownOpening(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComparePreviousToolStripMenuItem.DropDownOpening
         ' The list is rebuilt on every opening, so it always reflects the currently selected row.
         Me.ComparePreviousToolStripMenuItem.DropDownItems.Clear()
         ' Previous events are listed only when exactly one row is selected. Otherwise the submenu

@@ -80,7 +80,7 @@ Partial Public Class DDLHistoryTool
     ''' Scripts the current definition from the server of the selected tree node, to diff against a
     ''' recorded version.
     ''' </summary>
-    Private Sub CompareLiveToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CompareLiveToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CompareLiveToolStripMenuItem.Click
         Dim dbName, objName, schName, objType As String
 
         dbName = CStr(CType(Me.gvHistory.SelectedRows(0).DataBoundItem, DataRowView).Item("DatabaseName"))
@@ -139,14 +139,14 @@ Partial Public Class DDLHistoryTool
         End Try
     End Sub
 
-    Private Sub tsbRefreshTable_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub tsbRefreshTable_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsbRefreshTable.Click
         showHistory()
     End Sub
 
     ''' <summary>
     ''' Runs on a background thread; any failure leaves latestVersion as Nothing.
     ''' </summary>
-    Private Sub bwVersionCheck_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub bwVersionCheck_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bwVersionCheck.DoWork
         Try
             latestVersion = Common.GetLatestVersion()
         Catch ex As Exception
@@ -154,7 +154,7 @@ Partial Public Class DDLHistoryTool
         End Try
     End Sub
 
-    Private Sub bwVersionCheck_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub bwVersionCheck_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bwVersionCheck.RunWorkerCompleted
         Try
             Dim currentVersion As Version
             currentVersion = My.Application.Info.Version

@@ -113,7 +113,7 @@ Partial Public Class DDLHistoryTool
         End If
     End Sub
 
-    Private Sub tsbFilter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsbFilter.Click
+    Private Sub tsbFilter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsbFilter.Click, tsbFilter2.Click
         Dim DDLHistoryFilter As New DDLHistoryFilter
         DDLHistoryFilter.Filter = filter
         DDLHistoryFilter.ShowDialog()
@@ -200,7 +200,7 @@ Partial Public Class DDLHistoryTool
         gvHistory.RowHeadersVisible = True
     End Sub
 
-    Private Sub CopyALLToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CopyALLToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyALLToolStripMenuItem.Click
         gvHistory.RowHeadersVisible = False
         gvHistory.SelectAll()
         Windows.Forms.Clipboard.SetDataObject(gvHistory.GetClipboardContent)
@@ -542,4 +542,175 @@ Partial Public Class DDLHistoryTool
             End If
         End If
     End Sub
+
+#Region "Start and code panes"
+    Private Sub DDLHistoryTool_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        setDefaultPageSize()
+        txtCode1.ShowLineNumbers = My.Settings.LineNumbers
+        txtCode2.ShowLineNumbers = My.Settings.LineNumbers
+        setClipboard("", "", currentImage)
+        SetCode1("", Nothing, "")
+        setViewNormal(False)
+        If My.Settings.Connections IsNot Nothing Then
+            For Each protectedConnection As String In My.Settings.Connections
+                Try
+                    SqlTree1.AddConnection(DataProtection.UnprotectString(protectedConnection, Security.Cryptography.DataProtectionScope.CurrentUser))
+                Catch ex As Exception
+                    MessageBox.Show("Unable to restore a saved connection: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End Try
+            Next
+        End If
+        bwVersionCheck.RunWorkerAsync()
+    End Sub
+
+    ''' <summary>
+    ''' Puts code into the first pane, with the image and title shown above it.
+    ''' </summary>
+    Private Sub SetCode1(ByVal text As String, ByVal image As Image, ByVal label As String)
+        txtCode1.Text = text
+        lblTSQL.Image = image
+        lblTSQL.Text = label
+    End Sub
+
+    ''' <summary>
+    ''' Puts code into the second pane, the one compared against the first.
+    ''' </summary>
+    Private Sub SetCode2(ByVal text As String, ByVal image As Image, ByVal label As String)
+        txtCode2.Text = text
+        If text.Length = 0 Then
+            lblClipboard.Image = Nothing
+            lblClipboard.Text = "T-SQL Clipboard" & vbCrLf & "<Empty>"
+        Else
+            lblClipboard.Image = image
+            lblClipboard.Text = label
+        End If
+    End Sub
+
+    Private Sub txtCode1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtCode1.TextChanged
+        tsbClipboard.Enabled = txtCode1.Text.Length > 0
+        tsbSSMS.Enabled = txtCode1.Text.Length > 0
+        tsbDiffMerge.Enabled = txtCode1.Text.Length > 0 And txtCode2.Text.Length > 0
+        If txtCode1.Visible Then picLogo.Visible = txtCode1.Text.Length = 0
+    End Sub
+
+    Private Sub txtCode2_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtCode2.TextChanged
+        tsbDiffMerge.Enabled = txtCode1.Text.Length > 0 And txtCode2.Text.Length > 0
+    End Sub
+
+    ''' <summary>
+    ''' Selects the page size from the settings, adding it to the list when it is not one of its
+    ''' sizes.
+    ''' </summary>
+    Private Sub setDefaultPageSize()
+        Dim size As String = My.Settings.PageSize.ToString()
+        If Not tscPageSize.Items.Contains(size) Then tscPageSize.Items.Insert(tscPageSize.Items.Count - 1, size)
+        tscPageSize.SelectedItem = size
+    End Sub
+#End Region
+
+#Region "History of the selected node"
+    ''' <summary>
+    ''' The name the recorded events give the node's server: its machine name, and its instance
+    ''' for a named instance.
+    ''' </summary>
+    Private Shared Function eventServerName(ByVal node As SQLTreeNode) As String
+        Dim srv = node.GetServer()
+        If srv.InstanceName.Length > 0 Then Return srv.NetName & "\" & srv.InstanceName
+        Return srv.NetName
+    End Function
+
+    ''' <summary>
+    ''' Starts a new filter for the node: its server, and its database, object types, schema and
+    ''' object where it has them.
+    ''' </summary>
+    Private Sub showHistory(ByVal node As SQLTreeNode)
+        filter = New DDLCodeHistoryFilter(node.GetDDLConnectionString())
+        filter.PageSize = selectedPageSize()
+        filter.Servers.SetSingleValue(eventServerName(node))
+        If node.NodeType <> SQLTreeNode.NodeTypes.Server AndAlso Not node.IsDatabaseRecycleBin Then
+            If node.DatabaseName IsNot Nothing Then filter.Databases.SetSingleValue(node.DatabaseName)
+            If node.ObjectTypes.Count > 0 Then filter.ObjectTypes.SelectedItems = node.ObjectTypes
+            If Not String.IsNullOrEmpty(node.SchemaName) Then filter.Schemas.SetSingleValue(node.SchemaName)
+            If Not String.IsNullOrEmpty(node.ObjectName) AndAlso node.NodeType <> SQLTreeNode.NodeTypes.AlphabetFolder Then filter.Objects.SetSingleValue(node.ObjectName)
+        End If
+        If node.IsDatabaseRecycleBin Then filter.ObjectTypes.SetSingleValue("DATABASE")
+        showHistory()
+    End Sub
+
+    ''' <summary>
+    ''' Queries the current filter's page on bwDDLHistory; a query still running is aborted.
+    ''' </summary>
+    Private Sub showHistory()
+        If filter Is Nothing Then Return
+        If bwDDLHistory IsNot Nothing AndAlso bwDDLHistory.IsBusy Then
+            RemoveHandler bwDDLHistory.RunWorkerCompleted, AddressOf bwDDLHistory_RunWorkerCompleted
+            bwDDLHistory.Abort()
+        End If
+        bwDDLHistory = New AbortableBackgroundWorker()
+        AddHandler bwDDLHistory.DoWork, AddressOf bwDDLHistory_DoWork
+        AddHandler bwDDLHistory.RunWorkerCompleted, AddressOf bwDDLHistory_RunWorkerCompleted
+        picDDLHistoryWait.Visible = True
+        gvHistory.Visible = False
+        tsHistory.Enabled = False
+        bwDDLHistory.RunWorkerAsync()
+    End Sub
+
+    Private Sub runShowHistory()
+        Try
+            dtHistory = filter.GetHistory()
+        Catch ex As Exception
+            historyError = ex
+            dtHistory = New System.Data.DataTable
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Lists the snapshots that hold the selected object, newest first.
+    ''' </summary>
+    Private Sub showSnapshotHistory(ByVal node As SQLTreeNode)
+        Dim dt As New System.Data.DataTable
+        If node.IsScriptableNode AndAlso node.NodeType <> SQLTreeNode.NodeTypes.Database AndAlso node.NodeType <> SQLTreeNode.NodeTypes.Server Then
+            Try
+                Using cn As SqlConnection = node.GetDDLConnection(), cmd As New SqlCommand("zzCodeHistory.SnapshotHistory_Get", cn), da As New SqlDataAdapter(cmd)
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = My.Settings.CommandTimeOut
+                    cmd.Parameters.AddWithValue("@DatabaseName", node.DatabaseName)
+                    cmd.Parameters.AddWithValue("@SchemaName", If(node.SchemaName, ""))
+                    cmd.Parameters.AddWithValue("@ObjectName", node.ObjectName)
+                    cmd.Parameters.AddWithValue("@ObjectType", node.PrimaryObjectType)
+                    da.Fill(dt)
+                End Using
+            Catch ex As Exception
+                MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End Try
+        End If
+        gvSnapshotHistory.AutoGenerateColumns = False
+        IgnoreSnapshotHistorySelectionChangedEvent = True
+        gvSnapshotHistory.DataSource = dt
+        IgnoreSnapshotHistorySelectionChangedEvent = False
+        gvSnapshotHistory.ClearSelection()
+    End Sub
+
+    ''' <summary>
+    ''' The DDL stored for a snapshot object node.
+    ''' </summary>
+    Private Function getSnapshotDDL(ByVal node As SQLTreeNode) As String
+        Return getSnapshotDDL(node.DDLID, node.GetDDLConnectionString())
+    End Function
+
+    ''' <summary>
+    ''' Reads the compressed DDL of a snapshot entry and returns it as text.
+    ''' </summary>
+    Private Function getSnapshotDDL(ByVal ddlRef As Integer, ByVal connectionString As String) As String
+        Using cn As New SqlConnection(connectionString), cmd As New SqlCommand("zzCodeHistory.SnapshotDDL_Get", cn)
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.CommandTimeout = My.Settings.CommandTimeOut
+            cmd.Parameters.AddWithValue("@DDLID", ddlRef)
+            cn.Open()
+            Dim ddl = cmd.ExecuteScalar()
+            If ddl Is Nothing OrElse IsDBNull(ddl) Then Return ""
+            Return Snapshot.UnCompressString(CType(ddl, Byte()))
+        End Using
+    End Function
+#End Region
 End Class
