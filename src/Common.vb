@@ -74,6 +74,30 @@ Public Module Common
     End Function
 
     ''' <summary>
+    ''' The name the recorded events give a server: its machine name, and its instance for a named
+    ''' instance.
+    ''' </summary>
+    Public Function EventServerName(ByVal server As Server) As String
+        If server.InstanceName.Length > 0 Then Return server.NetName & "\" & server.InstanceName
+        Return server.NetName
+    End Function
+
+    ''' <summary>
+    ''' Reads the compressed DDL of a snapshot entry and returns it as text.
+    ''' </summary>
+    Public Function GetSnapshotDDL(ByVal ddlRef As Integer, ByVal connectionString As String) As String
+        Using cn As New SqlConnection(connectionString), cmd As New SqlCommand("zzCodeHistory.SnapshotDDL_Get", cn)
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.CommandTimeout = My.Settings.CommandTimeOut
+            cmd.Parameters.AddWithValue("@DDLID", ddlRef)
+            cn.Open()
+            Dim ddl = cmd.ExecuteScalar()
+            If ddl Is Nothing OrElse IsDBNull(ddl) Then Return ""
+            Return Snapshot.UnCompressString(CType(ddl, Byte()))
+        End Using
+    End Function
+
+    ''' <summary>
     ''' The items joined into one line with the separator, e.g. "A, B, C".
     ''' </summary>
     Public Function ArrayListToCSV(ByVal items As ArrayList, ByVal separator As String) As String

@@ -91,6 +91,10 @@ Partial Public Class DDLHistoryTool
                 Me.SetCode1(snapshotCode, snapshotImage, snapshotcodeTitle)
             End If
         End If
+        If Not node.IsLiveObject AndAlso node.DDLID > 0 Then
+            objectName = node.GetServer.Name & "." & node.DatabaseName & If(node.ObjectName.Length = 0, "", "." & If(node.SchemaName.Length = 0, "", node.SchemaName & ".") & node.ObjectName)
+            Me.SetCode1(GetCommandForEvent(node.DDLID), historyImage, objectName & vbNewLine & "RECYCLE BIN")
+        End If
         ' A snapshot can only be taken of a live database node that has a history database and is
         ' not in the recycle bin.
         If node.HasSupportedCodeHistoryDB And node.NodeType = SQLTreeNode.NodeTypes.Database And node.IsChildOfDatabaseRecycleBin = False Then

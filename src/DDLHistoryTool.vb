@@ -610,23 +610,13 @@ Partial Public Class DDLHistoryTool
 
 #Region "History of the selected node"
     ''' <summary>
-    ''' The name the recorded events give the node's server: its machine name, and its instance
-    ''' for a named instance.
-    ''' </summary>
-    Private Shared Function eventServerName(ByVal node As SQLTreeNode) As String
-        Dim srv = node.GetServer()
-        If srv.InstanceName.Length > 0 Then Return srv.NetName & "\" & srv.InstanceName
-        Return srv.NetName
-    End Function
-
-    ''' <summary>
     ''' Starts a new filter for the node: its server, and its database, object types, schema and
     ''' object where it has them.
     ''' </summary>
     Private Sub showHistory(ByVal node As SQLTreeNode)
         filter = New DDLCodeHistoryFilter(node.GetDDLConnectionString())
         filter.PageSize = selectedPageSize()
-        filter.Servers.SetSingleValue(eventServerName(node))
+        filter.Servers.SetSingleValue(Common.EventServerName(node.GetServer()))
         If node.NodeType <> SQLTreeNode.NodeTypes.Server AndAlso Not node.IsDatabaseRecycleBin Then
             If node.DatabaseName IsNot Nothing Then filter.Databases.SetSingleValue(node.DatabaseName)
             If node.ObjectTypes.Count > 0 Then filter.ObjectTypes.SelectedItems = node.ObjectTypes
@@ -698,19 +688,8 @@ Partial Public Class DDLHistoryTool
         Return getSnapshotDDL(node.DDLID, node.GetDDLConnectionString())
     End Function
 
-    ''' <summary>
-    ''' Reads the compressed DDL of a snapshot entry and returns it as text.
-    ''' </summary>
     Private Function getSnapshotDDL(ByVal ddlRef As Integer, ByVal connectionString As String) As String
-        Using cn As New SqlConnection(connectionString), cmd As New SqlCommand("zzCodeHistory.SnapshotDDL_Get", cn)
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandTimeout = My.Settings.CommandTimeOut
-            cmd.Parameters.AddWithValue("@DDLID", ddlRef)
-            cn.Open()
-            Dim ddl = cmd.ExecuteScalar()
-            If ddl Is Nothing OrElse IsDBNull(ddl) Then Return ""
-            Return Snapshot.UnCompressString(CType(ddl, Byte()))
-        End Using
+        Return Common.GetSnapshotDDL(ddlRef, connectionString)
     End Function
 #End Region
 End Class
