@@ -438,6 +438,7 @@ Public Class SQLTree
         Dim connectionString = CType(node.Tag, Server).ConnectionContext.ConnectionString
         node.Tag = New Server(New ServerConnection(New SqlConnection(connectionString)))
         node.Refresh()
+        node.Collapse()
         node.Nodes.Clear()
         addPlaceHolder(node)
         node.SetTreeIconImage()
