@@ -106,7 +106,7 @@ Public Module UI
                 For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
                     If f.Modal Then
                         Dim text = FindField(f.GetType(), "msgbox_text")
-                        seen.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
+                        seen.Add(If(text IsNot Nothing, CStr(text.GetValue(f)), If(TypeOf f Is CodeViewer, CType(f, CodeViewer).Code, f.Text)))
                         f.DialogResult = answer
                     End If
                 Next

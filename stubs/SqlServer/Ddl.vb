@@ -323,7 +323,7 @@ Partial Public Class Engine
                         o.Opt("BROKER") = s.Opt("BROKER")
                     End If
             End Select
-            FireEvent(ctx, eventName, If(s.Scope = "SERVER", Nothing, db), Nothing, n.Name, s.Kind, Nothing, Nothing, s.Text())
+            FireEvent(ctx, eventName, If(s.Scope = "SERVER", Nothing, db), Nothing, n.Name, s.Kind, Nothing, Nothing, s.Text(), If(s.Action = "CREATE", o, Nothing))
         Next
     End Sub
 

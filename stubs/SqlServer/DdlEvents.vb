@@ -109,7 +109,7 @@ Partial Public Class Engine
     ''' <summary>Builds EVENTDATA for a DDL statement and hands it to the DDL triggers and event
     ''' notifications whose FOR lists cover its event type.</summary>
     Public Sub FireEvent(ctx As Ctx, eventName As String, db As Database, schemaName As String, objectName As String, objectType As String,
-                         targetName As String, targetType As String, commandText As String)
+                         targetName As String, targetType As String, commandText As String, Optional created As DbObject = Nothing)
         If DdlEvents.Find(eventName) Is Nothing Then Return
         Dim databaseLevel = DdlEvents.IsDatabaseLevel(eventName)
         Dim xml = "<EVENT_INSTANCE>" & X("EventType", eventName) & X("PostTime", DateTime.Now.ToString("yyyy-MM-ddTHH:mm:ss.fff")) &
@@ -126,7 +126,7 @@ Partial Public Class Engine
             notifications.AddRange(db.Items.Where(Function(i) i.Kind = "EVENT NOTIFICATION" AndAlso i.ParentId = 0))
         End If
         For Each t In triggers
-            If t.Disabled OrElse Not DdlEvents.Covers(t.Items, eventName) Then Continue For
+            If t Is created OrElse t.Disabled OrElse Not DdlEvents.Covers(t.Items, eventName) Then Continue For
             Dim inner As New Ctx With {.Engine = Me, .Session = ctx.Session, .Sink = ctx.Sink, .InProc = True, .ProcName = t.Name, .Db = If(t.Db, ctx.CurrentDb), .EventData = data}
             Try
                 RunList(ModuleOf(t).Body, inner)
@@ -134,7 +134,7 @@ Partial Public Class Engine
             End Try
         Next
         For Each n In notifications
-            If DdlEvents.Covers(n.Items, eventName) Then SendNotification(n, data)
+            If n IsNot created AndAlso DdlEvents.Covers(n.Items, eventName) Then SendNotification(n, data)
         Next
     End Sub
 
