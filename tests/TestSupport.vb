@@ -98,7 +98,7 @@ Public Module UI
     ''' Runs an action that may show message boxes or dialogs, answers each with the given result
     ''' and returns their texts in order.
     ''' </summary>
-    Public Function Answering(action As Action, Optional answer As DialogResult = DialogResult.OK) As List(Of String)
+    Public Function Answering(action As Action, Optional answer As DialogResult = DialogResult.OK, Optional onDialog As Action(Of Form) = Nothing) As List(Of String)
         Dim seen As New List(Of String)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
@@ -107,7 +107,11 @@ Public Module UI
                     If f.Modal Then
                         Dim text = FindField(f.GetType(), "msgbox_text")
                         seen.Add(If(text IsNot Nothing, CStr(text.GetValue(f)), If(TypeOf f Is CodeViewer, CType(f, CodeViewer).Code, f.Text)))
-                        f.DialogResult = answer
+                        If text Is Nothing AndAlso onDialog IsNot Nothing Then
+                            onDialog(f)
+                        Else
+                            f.DialogResult = answer
+                        End If
                     End If
                 Next
             End Sub
