@@ -85,6 +85,7 @@ Public Module UI
 
     ''' <summary>Lets the form's events, timers and background workers' completions run.</summary>
     Public Sub Pump(Optional until As Func(Of Boolean) = Nothing, Optional seconds As Double = 10)
+        If watchdog Is Nothing Then Return
         Dim deadline = DateTime.Now.AddSeconds(seconds)
         Do
             Application.DoEvents()
@@ -98,6 +99,29 @@ Public Module UI
     ''' Runs an action that may show message boxes or dialogs, answers each with the given result
     ''' and returns their texts in order.
     ''' </summary>
+    ''' <summary>Message boxes no test answered: closed, and written to the test output.</summary>
+    Public ReadOnly Unanswered As New List(Of String)
+    Private answeringNow As Boolean
+    Private ReadOnly watchdog As Timer = StartWatchdog()
+
+    Private Function StartWatchdog() As Timer
+        Dim t As New Timer With {.Interval = 500}
+        AddHandler t.Tick,
+            Sub()
+                If answeringNow Then Return
+                For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                    Dim text = FindField(f.GetType(), "msgbox_text")
+                    If f.Modal AndAlso text IsNot Nothing Then
+                        Unanswered.Add(CStr(text.GetValue(f)))
+                        Console.WriteLine("Unanswered message box: " & CStr(text.GetValue(f)))
+                        f.DialogResult = DialogResult.Cancel
+                    End If
+                Next
+            End Sub
+        t.Start()
+        Return t
+    End Function
+
     Public Function Answering(action As Action, Optional answer As DialogResult = DialogResult.OK, Optional onDialog As Action(Of Form) = Nothing) As List(Of String)
         Dim seen As New List(Of String)
         Dim timer As New Timer With {.Interval = 50}
@@ -116,9 +140,11 @@ Public Module UI
                 Next
             End Sub
         timer.Start()
+        answeringNow = True
         Try
             action()
         Finally
+            answeringNow = False
             timer.Stop()
         End Try
         Return seen
