@@ -548,7 +548,9 @@ Partial Public Class DDLHistoryTool
         setDefaultPageSize()
         txtCode1.ShowLineNumbers = My.Settings.LineNumbers
         txtCode2.ShowLineNumbers = My.Settings.LineNumbers
-        setClipboard("", "", currentImage)
+        SetCode2("", Nothing, "")
+        SplitCode.Panel2Collapsed = True
+        tsbClearClipboard.Enabled = False
         SetCode1("", Nothing, "")
         setViewNormal(False)
         If My.Settings.Connections IsNot Nothing Then

@@ -47,6 +47,9 @@ CREATE PROCEDURE dbo.GetCustomer @ID int AS SELECT Name FROM dbo.Customer WHERE 
             Assert.Equal("20", Field(Of ToolStripComboBox)(form, "tscPageSize").SelectedItem)
             Assert.True(Field(Of PictureBox)(form, "picLogo").Visible)
             Assert.True(Field(Of SplitContainer)(form, "SplitCode").Panel2Collapsed)
+            Pump(Function() Not Field(Of System.ComponentModel.BackgroundWorker)(form, "bwVersionCheck").IsBusy)
+            Pump()
+            Assert.Empty(Unanswered)
         End Using
     End Sub
 
