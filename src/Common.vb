@@ -126,11 +126,16 @@ Public Module Common
         End Using
     End Function
 
-    Private Function fillSnapshotTable(ByVal table As DataTable, ByVal procedure As String, ByVal snapshotID As Integer, ByVal connectionString As String) As DataTable
-        Using cn As New SqlConnection(connectionString), cmd As New SqlCommand(procedure, cn), da As New SqlDataAdapter(cmd)
-            cmd.CommandType = CommandType.StoredProcedure
+    ''' <summary>
+    ''' Fills the table with the rows of a query or procedure; parameters come as name, value pairs.
+    ''' </summary>
+    Public Function FillTable(ByVal table As DataTable, ByVal connectionString As String, ByVal sql As String, ByVal commandType As CommandType, ByVal ParamArray parameters As Object()) As DataTable
+        Using cn As New SqlConnection(connectionString), cmd As New SqlCommand(sql, cn), da As New SqlDataAdapter(cmd)
+            cmd.CommandType = commandType
             cmd.CommandTimeout = My.Settings.CommandTimeOut
-            cmd.Parameters.AddWithValue("@SnapshotID", snapshotID)
+            For i As Integer = 0 To parameters.Length - 1 Step 2
+                cmd.Parameters.AddWithValue(CStr(parameters(i)), parameters(i + 1))
+            Next
             da.Fill(table)
         End Using
         Return table
@@ -140,13 +145,13 @@ Public Module Common
     ''' The number of objects of each type in a snapshot, for the snapshot report.
     ''' </summary>
     Public Function getSnapshotStatsDT(ByVal snapshotID As Integer, ByVal connectionString As String) As SnapshotStats.SnapshotStatsDataTable
-        Return CType(fillSnapshotTable(New SnapshotStats.SnapshotStatsDataTable(), "zzCodeHistory.SnapshotStats_Get", snapshotID, connectionString), SnapshotStats.SnapshotStatsDataTable)
+        Return CType(FillTable(New SnapshotStats.SnapshotStatsDataTable(), connectionString, "zzCodeHistory.SnapshotStats_Get", CommandType.StoredProcedure, "@SnapshotID", snapshotID), SnapshotStats.SnapshotStatsDataTable)
     End Function
 
     ''' <summary>
     ''' The snapshot's own row: name, folder, notes, source database, date and creator.
     ''' </summary>
     Public Function getSnapshotInfoDT(ByVal snapshotID As Integer, ByVal connectionString As String) As SnapshotStats.SnapshotInfoDataTable
-        Return CType(fillSnapshotTable(New SnapshotStats.SnapshotInfoDataTable(), "zzCodeHistory.SnapshotInfo_Get", snapshotID, connectionString), SnapshotStats.SnapshotInfoDataTable)
+        Return CType(FillTable(New SnapshotStats.SnapshotInfoDataTable(), connectionString, "zzCodeHistory.SnapshotInfo_Get", CommandType.StoredProcedure, "@SnapshotID", snapshotID), SnapshotStats.SnapshotInfoDataTable)
     End Function
 End Module

@@ -663,15 +663,8 @@ Partial Public Class DDLHistoryTool
         Dim dt As New System.Data.DataTable
         If node.IsScriptableNode AndAlso node.NodeType <> SQLTreeNode.NodeTypes.Database AndAlso node.NodeType <> SQLTreeNode.NodeTypes.Server Then
             Try
-                Using cn As SqlConnection = node.GetDDLConnection(), cmd As New SqlCommand("zzCodeHistory.SnapshotHistory_Get", cn), da As New SqlDataAdapter(cmd)
-                    cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = My.Settings.CommandTimeOut
-                    cmd.Parameters.AddWithValue("@DatabaseName", node.DatabaseName)
-                    cmd.Parameters.AddWithValue("@SchemaName", If(node.SchemaName, ""))
-                    cmd.Parameters.AddWithValue("@ObjectName", node.ObjectName)
-                    cmd.Parameters.AddWithValue("@ObjectType", node.PrimaryObjectType)
-                    da.Fill(dt)
-                End Using
+                Common.FillTable(dt, node.GetDDLConnectionString(), "zzCodeHistory.SnapshotHistory_Get", CommandType.StoredProcedure,
+                                 "@DatabaseName", node.DatabaseName, "@SchemaName", If(node.SchemaName, ""), "@ObjectName", node.ObjectName, "@ObjectType", node.PrimaryObjectType)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try

@@ -228,25 +228,8 @@ Public Class SQLTree
 #Region "Code history: tracking status, recycle bins and snapshots"
     Private Const NotificationName As String = "zzCodeHistory_DDLEvent_Notification"
 
-    Private Shared Function scalar(ByVal connectionString As String, ByVal sql As String, ByVal ParamArray parameters As Object()) As Object
-        Using cn As New SqlConnection(connectionString), cmd As New SqlCommand(sql, cn)
-            For i As Integer = 0 To parameters.Length - 1 Step 2
-                cmd.Parameters.AddWithValue(CStr(parameters(i)), parameters(i + 1))
-            Next
-            cn.Open()
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
-    Private Shared Function query(ByVal connectionString As String, ByVal sql As String, ByVal commandType As CommandType, ByVal ParamArray parameters As Object()) As DataTable
-        Dim dt As New DataTable
-        Using cn As New SqlConnection(connectionString), cmd As New SqlCommand(sql, cn) With {.CommandType = commandType, .CommandTimeout = My.Settings.CommandTimeOut}, da As New SqlDataAdapter(cmd)
-            For i As Integer = 0 To parameters.Length - 1 Step 2
-                cmd.Parameters.AddWithValue(CStr(parameters(i)), parameters(i + 1))
-            Next
-            da.Fill(dt)
-        End Using
-        Return dt
+    Private Shared Function notificationCount(ByVal node As SQLTreeNode, ByVal catalogView As String) As Integer
+        Return CInt(Common.FillTable(New DataTable, node.GetContextConnectionString(), "SELECT COUNT(*) FROM " & catalogView & " WHERE name = @Name", CommandType.Text, "@Name", NotificationName).Rows(0)(0))
     End Function
 
     ''' <summary>
@@ -257,41 +240,45 @@ Public Class SQLTree
         Dim warning As Boolean = serverNode.HasCodeHistoryDB AndAlso Not serverNode.HasSupportedCodeHistoryDB
         Dim serverTracking As Boolean = False
         If serverNode.HasSupportedCodeHistoryDB Then
-            serverTracking = CInt(scalar(serverNode.GetContextConnectionString(), "SELECT COUNT(*) FROM sys.server_event_notifications WHERE name = @Name", "@Name", NotificationName)) > 0
+            serverTracking = notificationCount(serverNode, "sys.server_event_notifications") > 0
         End If
         serverNode.EventTrackingStatus = If(warning, SQLTreeNode.EventTrackingStates.Warning, If(serverTracking, SQLTreeNode.EventTrackingStates.TrackingServer, SQLTreeNode.EventTrackingStates.None))
         For Each dbNode As SQLTreeNode In serverNode.Nodes
             If dbNode.NodeType <> SQLTreeNode.NodeTypes.Database OrElse dbNode.Tag Is Nothing Then Continue For
             Dim status = serverNode.EventTrackingStatus
             If Not warning AndAlso serverNode.HasCodeHistoryDB AndAlso CType(dbNode.Tag, Database).IsAccessible Then
-                If CInt(scalar(dbNode.GetContextConnectionString(), "SELECT COUNT(*) FROM sys.event_notifications WHERE name = @Name", "@Name", NotificationName)) > 0 Then status = SQLTreeNode.EventTrackingStates.TrackingDatabase
+                If notificationCount(dbNode, "sys.event_notifications") > 0 Then status = SQLTreeNode.EventTrackingStates.TrackingDatabase
             End If
             dbNode.EventTrackingStatus = status
         Next
     End Sub
 
     ''' <summary>
+    ''' Each container's recycle bin query and the node type of its objects.
+    ''' </summary>
+    Private Shared ReadOnly bins As New Dictionary(Of SQLTreeNode.NodeTypes, KeyValuePair(Of String, SQLTreeNode.NodeTypes)) From {
+        {SQLTreeNode.NodeTypes.Server, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLDBRecycleBin", SQLTreeNode.NodeTypes.Database)},
+        {SQLTreeNode.NodeTypes.TableContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLTableRecycleBin", SQLTreeNode.NodeTypes.Table)},
+        {SQLTreeNode.NodeTypes.ViewContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLViewRecycleBin", SQLTreeNode.NodeTypes.View)},
+        {SQLTreeNode.NodeTypes.StoredProcedureContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLStoredProcedureRecycleBin", SQLTreeNode.NodeTypes.StoredProcedure)},
+        {SQLTreeNode.NodeTypes.FunctionContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLFunctionRecycleBin", SQLTreeNode.NodeTypes.ScalarOrTableFunction)},
+        {SQLTreeNode.NodeTypes.AggregateFunctionContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLAggregateRecycleBin", SQLTreeNode.NodeTypes.AggregateFunction)},
+        {SQLTreeNode.NodeTypes.SynonymContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLSynonymRecycleBin", SQLTreeNode.NodeTypes.Synonym)},
+        {SQLTreeNode.NodeTypes.DatabaseTriggerContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLDBTriggerRecycleBin", SQLTreeNode.NodeTypes.DatabaseTrigger)},
+        {SQLTreeNode.NodeTypes.TriggerContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLTriggerRecycleBin", SQLTreeNode.NodeTypes.Trigger)},
+        {SQLTreeNode.NodeTypes.IndexContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLIndexRecycleBin", SQLTreeNode.NodeTypes.Index)},
+        {SQLTreeNode.NodeTypes.AssemblyContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLAssemblyRecycleBin", SQLTreeNode.NodeTypes.DeletedAssembly)},
+        {SQLTreeNode.NodeTypes.TypesContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLTypesRecycleBin", SQLTreeNode.NodeTypes.Type)},
+        {SQLTreeNode.NodeTypes.UserContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLUserRecycleBin", SQLTreeNode.NodeTypes.User)},
+        {SQLTreeNode.NodeTypes.RoleContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLRoleRecycleBin", SQLTreeNode.NodeTypes.Role)},
+        {SQLTreeNode.NodeTypes.ApplicationRoleContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLAppRoleRecycleBin", SQLTreeNode.NodeTypes.ApplicationRole)},
+        {SQLTreeNode.NodeTypes.SchemaContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLSchemaRecycleBin", SQLTreeNode.NodeTypes.Schema)}}
+
+    ''' <summary>
     ''' The recycle bin query and the node type of its objects for a container, or Nothing when
     ''' the container has no recycle bin.
     ''' </summary>
     Private Shared Function recycleBinOf(ByVal container As SQLTreeNode.NodeTypes, ByRef objectType As SQLTreeNode.NodeTypes) As String
-        Dim bins As New Dictionary(Of SQLTreeNode.NodeTypes, KeyValuePair(Of String, SQLTreeNode.NodeTypes)) From {
-            {SQLTreeNode.NodeTypes.Server, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLDBRecycleBin", SQLTreeNode.NodeTypes.Database)},
-            {SQLTreeNode.NodeTypes.TableContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLTableRecycleBin", SQLTreeNode.NodeTypes.Table)},
-            {SQLTreeNode.NodeTypes.ViewContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLViewRecycleBin", SQLTreeNode.NodeTypes.View)},
-            {SQLTreeNode.NodeTypes.StoredProcedureContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLStoredProcedureRecycleBin", SQLTreeNode.NodeTypes.StoredProcedure)},
-            {SQLTreeNode.NodeTypes.FunctionContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLFunctionRecycleBin", SQLTreeNode.NodeTypes.ScalarOrTableFunction)},
-            {SQLTreeNode.NodeTypes.AggregateFunctionContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLAggregateRecycleBin", SQLTreeNode.NodeTypes.AggregateFunction)},
-            {SQLTreeNode.NodeTypes.SynonymContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLSynonymRecycleBin", SQLTreeNode.NodeTypes.Synonym)},
-            {SQLTreeNode.NodeTypes.DatabaseTriggerContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLDBTriggerRecycleBin", SQLTreeNode.NodeTypes.DatabaseTrigger)},
-            {SQLTreeNode.NodeTypes.TriggerContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLTriggerRecycleBin", SQLTreeNode.NodeTypes.Trigger)},
-            {SQLTreeNode.NodeTypes.IndexContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLIndexRecycleBin", SQLTreeNode.NodeTypes.Index)},
-            {SQLTreeNode.NodeTypes.AssemblyContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLAssemblyRecycleBin", SQLTreeNode.NodeTypes.DeletedAssembly)},
-            {SQLTreeNode.NodeTypes.TypesContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLTypesRecycleBin", SQLTreeNode.NodeTypes.Type)},
-            {SQLTreeNode.NodeTypes.UserContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLUserRecycleBin", SQLTreeNode.NodeTypes.User)},
-            {SQLTreeNode.NodeTypes.RoleContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLRoleRecycleBin", SQLTreeNode.NodeTypes.Role)},
-            {SQLTreeNode.NodeTypes.ApplicationRoleContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLAppRoleRecycleBin", SQLTreeNode.NodeTypes.ApplicationRole)},
-            {SQLTreeNode.NodeTypes.SchemaContainer, New KeyValuePair(Of String, SQLTreeNode.NodeTypes)("TSQLSchemaRecycleBin", SQLTreeNode.NodeTypes.Schema)}}
         If Not bins.ContainsKey(container) Then Return Nothing
         objectType = bins(container).Value
         Return bins(container).Key
@@ -317,7 +304,7 @@ Public Class SQLTree
         Dim objectType As SQLTreeNode.NodeTypes
         Dim sql As String = My.Resources.ResourceManager.GetString(recycleBinOf(container.NodeType, objectType))
         Dim tableName As String = If(TryCast(container.Parent, SQLTreeNode) Is Nothing, "", CType(container.Parent, SQLTreeNode).ObjectName)
-        Dim dt = query(container.GetContextConnectionString(), sql, CommandType.Text, "@ServerName", Common.EventServerName(bin.GetServer()), "@TableName", If(tableName, ""))
+        Dim dt = Common.FillTable(New DataTable, container.GetContextConnectionString(), sql, CommandType.Text, "@ServerName", Common.EventServerName(bin.GetServer()), "@TableName", If(tableName, ""))
         For Each r As DataRow In dt.Rows
             Dim schema As String = If(dt.Columns.Contains("SchemaName"), CStr(r("SchemaName")), "")
             Dim name As String = CStr(r("ObjectName"))
@@ -336,7 +323,7 @@ Public Class SQLTree
     Private Shared Sub fillSnapshotFolder(ByVal folder As SQLTreeNode)
         Dim serverNode = folder.GetServerNode()
         Dim folderNode As SQLTreeNode = Nothing
-        For Each r As DataRow In query(serverNode.GetDDLConnectionString(), "zzCodeHistory.Snapshots_Get", CommandType.StoredProcedure).Rows
+        For Each r As DataRow In Common.FillTable(New DataTable, serverNode.GetDDLConnectionString(), "zzCodeHistory.Snapshots_Get", CommandType.StoredProcedure).Rows
             If folderNode Is Nothing OrElse folderNode.Text <> CStr(r("Folder")) Then
                 folderNode = New SQLTreeNode(CStr(r("Folder")), SQLTreeNode.NodeTypes.DDLSnapshotDatabaseFolder, "", "", Nothing)
                 folder.Nodes.Add(folderNode)
@@ -385,7 +372,7 @@ Public Class SQLTree
         add(security, "Roles", SQLTreeNode.NodeTypes.RoleContainer)
         add(security, "Application Roles", SQLTreeNode.NodeTypes.ApplicationRoleContainer)
         add(security, "Schemas", SQLTreeNode.NodeTypes.SchemaContainer)
-        For Each r As DataRow In query(snapshotNode.GetDDLConnectionString(), "zzCodeHistory.SnapshotObjects_Get", CommandType.StoredProcedure, "@SnapshotID", id).Rows
+        For Each r As DataRow In Common.FillTable(New DataTable, snapshotNode.GetDDLConnectionString(), "zzCodeHistory.SnapshotObjects_Get", CommandType.StoredProcedure, "@SnapshotID", id).Rows
             Dim objectType As String = CStr(r("ObjectType"))
             Dim subType = CType(CInt(r("ObjectType2")), Snapshot.ObjectType2)
             Dim nodeType As SQLTreeNode.NodeTypes
@@ -549,12 +536,12 @@ Public Class SQLTree
                 If Not serverNode.HasSupportedCodeHistoryDB Then Continue For
                 Dim ddlConnection = serverNode.GetDDLConnectionString()
                 If wholeDatabase Then
-                    For Each r As DataRow In query(ddlConnection, "zzCodeHistory.Snapshots_Get", CommandType.StoredProcedure).Rows
+                    For Each r As DataRow In Common.FillTable(New DataTable, ddlConnection, "zzCodeHistory.Snapshots_Get", CommandType.StoredProcedure).Rows
                         Dim snapshotDB As New Common.DDLSnapshotDB With {.SnapshotID = CInt(r("SnapshotID")), .SnapshotName = CStr(r("SnapshotName")), .DDLConnectionString = ddlConnection}
                         mnuQuickCompare.DropDownItems.Add("Snapshot: " & snapshotDB.SnapshotName, Nothing, Sub() RaiseEvent QuickCompareDB(Nothing, snapshotDB, qcType))
                     Next
                 Else
-                    Dim rows = query(ddlConnection, "SELECT o.DDLID, s.SnapshotID, s.SnapshotName, s.SnapshotDate, s.SourceDatabaseName FROM zzCodeHistory.SnapshotObjects o INNER JOIN zzCodeHistory.Snapshot s ON s.SnapshotID = o.SnapshotID" &
+                    Dim rows = Common.FillTable(New DataTable, ddlConnection, "SELECT o.DDLID, s.SnapshotID, s.SnapshotName, s.SnapshotDate, s.SourceDatabaseName FROM zzCodeHistory.SnapshotObjects o INNER JOIN zzCodeHistory.Snapshot s ON s.SnapshotID = o.SnapshotID" &
                         " WHERE o.SchemaName = @SchemaName AND o.ObjectName = @ObjectName ORDER BY s.SnapshotDate DESC", CommandType.Text, "@SchemaName", If(node.SchemaName, ""), "@ObjectName", node.ObjectName).Rows
                     For Each r As DataRow In rows
                         If CInt(r("SnapshotID")) = node.SnapshotID Then Continue For
