@@ -130,13 +130,13 @@ Module Program
 
     ''' <summary>Creates what only side 1 has, recreates what differs and drops what only side 2 has.</summary>
     Private Function SyncScript(side1 As SortedDictionary(Of String, String), side2 As SortedDictionary(Of String, String), results As SortedDictionary(Of String, String)) As String
+        Dim dropType = New Dictionary(Of String, String) From {{"Stored Procedures", "PROCEDURE"}, {"Functions", "FUNCTION"}, {"Tables", "TABLE"}, {"Views", "VIEW"}, {"Synonyms", "SYNONYM"},
+            {"Aggregates", "AGGREGATE"}, {"Assemblies", "ASSEMBLY"}, {"Users", "USER"}, {"Roles", "ROLE"}, {"Schemas", "SCHEMA"}, {"Application Roles", "APPLICATION ROLE"},
+            {"User-defined Data Types", "TYPE"}, {"XML Schema Collections", "XML SCHEMA COLLECTION"}, {"Database Triggers", "TRIGGER"}}
         Dim sb As New StringBuilder("-- Synchronization script: makes side 2 like side 1" & vbCrLf)
         For Each r In results.Where(Function(x) x.Value <> "Identical")
             sb.AppendLine("-- " & r.Value & ": " & r.Key)
             Dim kind = Path.GetDirectoryName(r.Key).Split("\"c).Last()
-            Dim dropType = New Dictionary(Of String, String) From {{"Stored Procedures", "PROCEDURE"}, {"Functions", "FUNCTION"}, {"Tables", "TABLE"}, {"Views", "VIEW"}, {"Synonyms", "SYNONYM"},
-                {"Aggregates", "AGGREGATE"}, {"Assemblies", "ASSEMBLY"}, {"Users", "USER"}, {"Roles", "ROLE"}, {"Schemas", "SCHEMA"}, {"Application Roles", "APPLICATION ROLE"},
-                {"User-defined Data Types", "TYPE"}, {"XML Schema Collections", "XML SCHEMA COLLECTION"}, {"Database Triggers", "TRIGGER"}}
             Dim name = Path.GetFileNameWithoutExtension(r.Key)
             If r.Value <> "Only in 1" AndAlso dropType.ContainsKey(kind) Then
                 sb.AppendLine("DROP " & dropType(kind) & " " & String.Join(".", name.Split("."c).Select(Function(p) "[" & p & "]")) & If(kind = "Database Triggers", " ON DATABASE", ""))

@@ -55,11 +55,10 @@ Partial Public Class Engine
     End Function
 
     ' ------------------------------------------------------------ entry points
-    Public Sub Execute(session As Session, sql As String, sink As IResultSink, Optional vars As Dictionary(Of String, Variable) = Nothing)
+    Public Sub Execute(session As Session, sql As String, sink As IResultSink)
         SyncLock Lock
             Dim stmts = New Parser(sql).ParseBatch()
             Dim ctx As New Ctx With {.Engine = Me, .Session = session, .Sink = sink}
-            If vars IsNot Nothing Then ctx.Vars = vars : ctx.InProc = True
             Try
                 RunList(stmts, ctx)
             Catch r As ReturnSignal
@@ -74,28 +73,19 @@ Partial Public Class Engine
     Public Function ExecuteRpc(session As Session, procName As String, args As List(Of RpcParam), sink As IResultSink) As Integer
         SyncLock Lock
             Try
-                If procName.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
-                    Dim sql As String = ToText(args(0).Value)
-                    Dim vars As New Dictionary(Of String, Variable)(StringComparer.OrdinalIgnoreCase)
-                    If args.Count > 1 Then
-                        Dim defs = New Parser(ToText(args(1).Value)).ParseParamList()
-                        For Each d In defs
-                            Dim rp = args.Skip(2).FirstOrDefault(Function(a) ParamKey(a.Name) = ParamKey(d.Name))
-                            vars(d.Name) = New Variable With {.Type = d.Type, .Value = If(rp Is Nothing, Nothing, ConvertTo(rp.Value, d.Type))}
-                        Next
-                    End If
-                    Execute(session, sql, sink, vars)
-                    For Each rp In args.Skip(2)
-                        If rp.IsOutput AndAlso vars.ContainsKey(ParamKey(rp.Name)) Then rp.Value = vars(ParamKey(rp.Name)).Value
-                    Next
-                    Return 0
-                End If
                 Dim ctx As New Ctx With {.Engine = Me, .Session = session, .Sink = sink, .InProc = True}
-                Dim proc = ResolveProc(New Parser(procName).ParseObjNamePublic(), ctx)
                 Dim callArgs As New List(Of ExecArg)
                 For Each rp In args
                     callArgs.Add(New ExecArg With {.Name = If(rp.Name = "", Nothing, ParamKey(rp.Name)), .Value = New LiteralExpr With {.Value = rp.Value}, .IsOutput = rp.IsOutput, .IsDefault = rp.IsDefault})
                 Next
+                If procName.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
+                    Dim results = RunSpExecuteSql(callArgs, ctx)
+                    For i As Integer = 0 To args.Count - 1
+                        If args(i).IsOutput AndAlso results.ContainsKey(callArgs(i)) Then args(i).Value = results(callArgs(i))
+                    Next
+                    Return 0
+                End If
+                Dim proc = ResolveProc(New Parser(procName).ParseObjNamePublic(), ctx)
                 Dim outputs As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
                 Dim status = CallProc(proc, callArgs, ctx, outputs)
                 For Each rp In args
@@ -285,26 +275,11 @@ Partial Public Class Engine
         Dim name As ObjName = e.Proc
         If e.ProcVar IsNot Nothing Then name = New Parser(ToText(GetVar(ctx, e.ProcVar).Value)).ParseObjNamePublic()
         If name.Name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
-            Dim vars As New Dictionary(Of String, Variable)(StringComparer.OrdinalIgnoreCase)
-            Dim defs As List(Of ParamDef) = If(e.Args.Count > 1, New Parser(ToText(e.Args(1).Value.Eval(ctx))).ParseParamList(), New List(Of ParamDef))
-            For i As Integer = 0 To defs.Count - 1
-                Dim d = defs(i)
-                Dim a = e.Args.Skip(2).FirstOrDefault(Function(x) x.Name IsNot Nothing AndAlso x.Name.Equals(d.Name, StringComparison.OrdinalIgnoreCase))
-                If a Is Nothing AndAlso i + 2 < e.Args.Count AndAlso e.Args(i + 2).Name Is Nothing Then a = e.Args(i + 2)
-                vars(d.Name) = New Variable With {.Type = d.Type, .Value = If(a Is Nothing OrElse a.Value Is Nothing, Nothing, ConvertTo(a.Value.Eval(ctx), d.Type))}
-            Next
-            Dim inner As New Ctx With {.Engine = Me, .Session = ctx.Session, .Sink = ctx.Sink, .InProc = True, .Vars = vars}
-            Try
-                RunList(New Parser(ToText(e.Args(0).Value.Eval(ctx))).ParseBatch(), inner)
-            Catch r As ReturnSignal
-            End Try
-            For i As Integer = 0 To defs.Count - 1
-                Dim d = defs(i)
-                Dim a = e.Args.Skip(2).FirstOrDefault(Function(x) x.Name IsNot Nothing AndAlso x.Name.Equals(d.Name, StringComparison.OrdinalIgnoreCase))
-                If a Is Nothing AndAlso i + 2 < e.Args.Count AndAlso e.Args(i + 2).Name Is Nothing Then a = e.Args(i + 2)
-                If a IsNot Nothing AndAlso a.IsOutput AndAlso TypeOf a.Value Is VarExpr Then
+            Dim results = RunSpExecuteSql(e.Args, ctx)
+            For Each a In e.Args
+                If a.IsOutput AndAlso TypeOf a.Value Is VarExpr AndAlso results.ContainsKey(a) Then
                     Dim v = GetVar(ctx, CType(a.Value, VarExpr).Name)
-                    v.Value = ConvertTo(vars(d.Name).Value, v.Type)
+                    v.Value = ConvertTo(results(a), v.Type)
                 End If
             Next
             Return
@@ -333,6 +308,29 @@ Partial Public Class Engine
         Next
         If e.ReturnVar IsNot Nothing Then GetVar(ctx, e.ReturnVar).Value = status
     End Sub
+
+    ''' <summary>
+    ''' sp_executesql: runs the statement with the parameters its declaration list names, each bound
+    ''' to an argument by name or else by position; returns each bound argument's value after the run.
+    ''' </summary>
+    Private Function RunSpExecuteSql(args As List(Of ExecArg), ctx As Ctx) As Dictionary(Of ExecArg, Object)
+        Dim vars As New Dictionary(Of String, Variable)(StringComparer.OrdinalIgnoreCase)
+        Dim bound As New Dictionary(Of ExecArg, String)
+        Dim defs As List(Of ParamDef) = If(args.Count > 1, New Parser(ToText(args(1).Value.Eval(ctx))).ParseParamList(), New List(Of ParamDef))
+        For i As Integer = 0 To defs.Count - 1
+            Dim d = defs(i)
+            Dim a = args.Skip(2).FirstOrDefault(Function(x) x.Name IsNot Nothing AndAlso ParamKey(x.Name).Equals(d.Name, StringComparison.OrdinalIgnoreCase))
+            If a Is Nothing AndAlso i + 2 < args.Count AndAlso args(i + 2).Name Is Nothing Then a = args(i + 2)
+            If a IsNot Nothing Then bound(a) = d.Name
+            vars(d.Name) = New Variable With {.Type = d.Type, .Value = If(a Is Nothing OrElse a.Value Is Nothing, Nothing, ConvertTo(a.Value.Eval(ctx), d.Type))}
+        Next
+        Dim inner As New Ctx With {.Engine = Me, .Session = ctx.Session, .Sink = ctx.Sink, .InProc = True, .Vars = vars}
+        Try
+            RunList(New Parser(ToText(args(0).Value.Eval(ctx))).ParseBatch(), inner)
+        Catch r As ReturnSignal
+        End Try
+        Return bound.ToDictionary(Function(kv) kv.Key, Function(kv) vars(kv.Value).Value)
+    End Function
 
     Public Function ResolveProc(name As ObjName, ctx As Ctx) As DbObject
         Dim o = ResolveObject(name, ctx, False)

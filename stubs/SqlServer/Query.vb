@@ -83,11 +83,7 @@ Partial Public Class Engine
         Public Keys As List(Of Object())
         Public Order As List(Of OrderItem)
         Public Function KeysEqual(x As Integer, y As Integer) As Boolean
-            Dim saved = Order
-            Order = Order.Select(Function(o) New OrderItem With {.Expr = o.Expr}).ToList()
-            Dim equal = CompareKeys(x, y) = 0
-            Order = saved
-            Return equal
+            Return CompareKeys(x, y) = 0
         End Function
         Public Function Compare(x As Integer, y As Integer) As Integer Implements IComparer(Of Integer).Compare
             Dim c = CompareKeys(x, y)
@@ -528,17 +524,12 @@ Partial Public Class Engine
     End Sub
 End Class
 
+''' <summary>Keeps the rows of the result sets, as INSERT ... EXEC needs them.</summary>
 Public Class CaptureSink
-    Implements IResultSink
+    Inherits NullSink
     Public Rows As New List(Of Object())
-    Public Sub ResultSet(columns As List(Of ColumnInfo), rows As List(Of Object())) Implements IResultSink.ResultSet
+    Public Overrides Sub ResultSet(columns As List(Of ColumnInfo), rows As List(Of Object()))
         Me.Rows.AddRange(rows)
-    End Sub
-    Public Sub Message(number As Integer, severity As Integer, text As String) Implements IResultSink.Message
-    End Sub
-    Public Sub Done(count As Long, hasCount As Boolean, inProc As Boolean) Implements IResultSink.Done
-    End Sub
-    Public Sub DatabaseChanged(oldName As String, newName As String) Implements IResultSink.DatabaseChanged
     End Sub
 End Class
 

@@ -387,7 +387,6 @@ Public Class TdsConnection
                 End Select
             Case &H63, &H23, &H22
                 Dim ptrLen As Integer = msg(p) : p += 1
-                If ptrLen = 0 AndAlso False Then Return Nothing
                 p += ptrLen + If(ptrLen > 0, 8, 0)
                 Dim n As Integer = BitConverter.ToInt32(msg, p) : p += 4
                 If n = -1 Then Return Nothing

@@ -24,7 +24,7 @@ End Interface
 Public Class NullSink
     Implements IResultSink
     Public Shared ReadOnly Instance As New NullSink()
-    Public Sub ResultSet(columns As List(Of ColumnInfo), rows As List(Of Object())) Implements IResultSink.ResultSet
+    Public Overridable Sub ResultSet(columns As List(Of ColumnInfo), rows As List(Of Object())) Implements IResultSink.ResultSet
     End Sub
     Public Sub Message(number As Integer, severity As Integer, text As String) Implements IResultSink.Message
     End Sub
