@@ -85,7 +85,7 @@ Public Module UI
 
     ''' <summary>Lets the form's events, timers and background workers' completions run.</summary>
     Public Sub Pump(Optional until As Func(Of Boolean) = Nothing, Optional seconds As Double = 10)
-        If watchdog Is Nothing Then Return
+        StartWatchdog()
         Dim deadline = DateTime.Now.AddSeconds(seconds)
         Do
             Application.DoEvents()
@@ -102,9 +102,11 @@ Public Module UI
     ''' <summary>Message boxes no test answered: closed, and written to the test output.</summary>
     Public ReadOnly Unanswered As New List(Of String)
     Private answeringNow As Boolean
-    Private ReadOnly watchdog As Timer = StartWatchdog()
+    Private watchdog As Timer
 
-    Private Function StartWatchdog() As Timer
+    ''' <summary>Starts, once, the timer that closes message boxes no test answers.</summary>
+    Private Sub StartWatchdog()
+        If watchdog IsNot Nothing Then Return
         Dim t As New Timer With {.Interval = 500}
         AddHandler t.Tick,
             Sub()
@@ -119,10 +121,11 @@ Public Module UI
                 Next
             End Sub
         t.Start()
-        Return t
-    End Function
+        watchdog = t
+    End Sub
 
     Public Function Answering(action As Action, Optional answer As DialogResult = DialogResult.OK, Optional onDialog As Action(Of Form) = Nothing) As List(Of String)
+        StartWatchdog()
         Dim seen As New List(Of String)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
