@@ -61,13 +61,19 @@ Public Class SQLTree
         TreeView1.Nodes.Remove(SelectedNode.GetServerNode())
     End Sub
 
+    ''' <summary>True while CollapseContext moves the selection away and back; the panes keep showing it.</summary>
+    Private collapsing As Boolean
+
     ''' <summary>
     ''' Collapses the tree, leaving only the path to the selected node open.
     ''' </summary>
     Public Sub CollapseContext()
         Dim selected = SelectedNode
+        collapsing = True
         TreeView1.CollapseAll()
         If selected IsNot Nothing Then selected.EnsureVisible()
+        TreeView1.SelectedNode = selected
+        collapsing = False
     End Sub
 
     Public Function GetDDLConnectionString() As String
@@ -83,7 +89,7 @@ Public Class SQLTree
     End Function
 
     Private Sub TreeView1_AfterSelect(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles TreeView1.AfterSelect
-        RaiseEvent AfterSelect(CType(e.Node, SQLTreeNode))
+        If Not collapsing Then RaiseEvent AfterSelect(CType(e.Node, SQLTreeNode))
     End Sub
 
     Private Sub TreeView1_BeforeExpand(ByVal sender As Object, ByVal e As TreeViewCancelEventArgs) Handles TreeView1.BeforeExpand

@@ -93,6 +93,7 @@ CREATE PROCEDURE dbo.GetCustomer @ID int AS SELECT Name FROM dbo.Customer WHERE 
         Dim tables = Expand(tree, "127.0.0.1," & server.Port, "Shop", "Tables")
         SelectNode(tree, tables.Nodes(0))
         tree.CollapseContext()
+        Assert.Same(tables.Nodes(0), tree.SelectedNode)
         Assert.False(Expand(tree, "127.0.0.1," & server.Port).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "master").IsExpanded)
         Assert.True(tables.IsExpanded)
 
