@@ -351,6 +351,7 @@ Public Class SQLTree
     Private Shared Sub fillSnapshotDatabase(ByVal snapshotNode As SQLTreeNode)
         Dim id = snapshotNode.SnapshotID
         Dim containers As New Dictionary(Of SQLTreeNode.NodeTypes, SQLTreeNode)
+        Dim filled As New HashSet(Of SQLTreeNode)
         Dim add = Function(parent As SQLTreeNode, text As String, nodeType As SQLTreeNode.NodeTypes) As SQLTreeNode
                       Dim c As New SQLTreeNode(text, nodeType, Nothing, id) With {.ObjectName = "", .SchemaName = ""}
                       parent.Nodes.Add(c)
@@ -416,9 +417,10 @@ Public Class SQLTree
             node.SnapshotID = id
             node.DDLID = CInt(r("DDLID"))
             containers(container).Nodes.Add(node)
+            filled.Add(containers(container))
         Next
         If My.Settings.SchemaFolders Then
-            For Each c In containers.Values
+            For Each c In filled
                 c.AddSchemaFolder()
             Next
         End If

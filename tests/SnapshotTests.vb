@@ -13,7 +13,6 @@ Public Class SnapshotTests
 
     Public Sub New()
         AppSettings.Reset()
-        AppSettings.SchemaFolders = False
         server.Run("CREATE DATABASE Shop
 GO
 USE Shop
@@ -88,6 +87,8 @@ CREATE TRIGGER NoDrops ON DATABASE FOR DROP_TABLE AS PRINT 'no'")
 
     <Fact>
     Public Sub SnapshotTree_ShowsFoldersObjectsWithStoredDDLAndTheReport()
+        AppSettings.SchemaFolderMinObjectCount = 1
+        server.Run("CREATE PROCEDURE sales.Totals AS SELECT 1", "Shop")
         Snapshot("First")
         server.Run("ALTER PROCEDURE dbo.GetOrders AS SELECT 2", "Shop")
         Dim snapshotDb = SnapshotNode("First")
@@ -95,9 +96,9 @@ CREATE TRIGGER NoDrops ON DATABASE FOR DROP_TABLE AS PRINT 'no'")
         SelectNode(tree, snapshotDb)
         Assert.True(Field(Of Microsoft.Reporting.WinForms.ReportViewer)(form, "ReportViewer1").Visible)
         Dim stats = CType(Field(Of Microsoft.Reporting.WinForms.ReportViewer)(form, "ReportViewer1").LocalReport.DataSources(0).Value, DataTable)
-        Assert.Contains(stats.Rows.Cast(Of DataRow)(), Function(r) CStr(r("ObjectType")) = "PROCEDURE" AndAlso CInt(r("ObjectCount")) = 1)
+        Assert.Contains(stats.Rows.Cast(Of DataRow)(), Function(r) CStr(r("ObjectType")) = "PROCEDURE" AndAlso CInt(r("ObjectCount")) = 2)
 
-        SelectNode(tree, Expand(tree, serverName, "DDL Snapshots", "Releases", "First", "Programmability", "Stored Procedures", "dbo.GetOrders"))
+        SelectNode(tree, Expand(tree, serverName, "DDL Snapshots", "Releases", "First", "Programmability", "Stored Procedures", "dbo", "GetOrders"))
         Assert.Contains("CREATE PROCEDURE dbo.GetOrders AS SELECT OrderID FROM sales.Orders", Code("txtCode1"))
         Assert.StartsWith(serverName & ".Shop.dbo.GetOrders" & vbCrLf & "SNAPSHOT | First | ", Field(Of Label)(form, "lblTSQL").Text)
     End Sub
@@ -127,13 +128,13 @@ CREATE TRIGGER NoDrops ON DATABASE FOR DROP_TABLE AS PRINT 'no'")
             Assert.Equal(DialogResult.None, dialog.DialogResult)
         End Using
         SelectNode(tree, SnapshotNode("First"))
-        Answering(Sub() Click(tree, "mnuEditSnapshot_Click"), onDialog:=
+        Assert.Single(Answering(Sub() Click(tree, "mnuEditSnapshot_Click"), onDialog:=
             Sub(f)
                 Field(Of TextBox)(f, "txtSnapshotName").Text = "Renamed"
                 Field(Of ComboBox)(f, "ddlFolder").Text = "Archive"
                 Field(Of TextBox)(f, "txtNotes").Text = "kept"
                 Click(f, "bttnOK_Click")
-            End Sub)
+            End Sub))
         Assert.Equal("Renamed", Expand(tree, serverName, "DDL Snapshots", "Archive", "Renamed").Text)
         Assert.Equal("kept", server.Scalar("SELECT Notes FROM zzCodeHistory.Snapshot WHERE SnapshotID = " & id, "zzCodeHistory"))
     End Sub
