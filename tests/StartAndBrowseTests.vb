@@ -14,7 +14,7 @@ USE Shop
 GO
 CREATE SCHEMA sales
 GO
-CREATE TABLE dbo.Customer (CustomerID int IDENTITY(1,1) PRIMARY KEY, Name nvarchar(50) NOT NULL)
+CREATE TABLE dbo.Customer (CustomerID int IDENTITY(1,1) PRIMARY KEY, Name nvarchar(50) NOT NULL, Notes nvarchar(500) NULL, Body nvarchar(max) NULL)
 GO
 CREATE TABLE sales.Orders (OrderID int NOT NULL, Amount decimal(10,2) NULL)
 GO
@@ -117,7 +117,13 @@ CREATE PROCEDURE dbo.GetCustomer @ID int AS SELECT Name FROM dbo.Customer WHERE 
             Assert.Equal("127.0.0.1," & server.Port & ".Shop.dbo.GetCustomer" & vbCrLf & "LIVE", Field(Of Label)(form, "lblTSQL").Text)
 
             SelectNode(tree, Expand(tree, "127.0.0.1," & server.Port, "Shop", "Tables").Nodes.Cast(Of SQLTreeNode)().First(Function(n) n.Text = "dbo.Customer"))
-            Assert.Contains("[CustomerID] [int] IDENTITY(1,1) NOT NULL", Field(Of ICSharpCode.TextEditor.TextEditorControl)(form, "txtCode1").Text)
+            Dim script = Field(Of ICSharpCode.TextEditor.TextEditorControl)(form, "txtCode1").Text
+            Assert.Contains("[CustomerID] [int] IDENTITY(1,1) NOT NULL", script)
+            Assert.Contains("[Notes] [nvarchar](500) NULL", script)
+            ' The script, with its filegroup clause, creates the dropped table again.
+            server.Run("DROP TABLE dbo.Customer", "Shop")
+            server.Run(script, "Shop")
+            Assert.Equal(1, server.Scalar("SELECT COUNT(*) FROM sys.tables WHERE name = 'Customer'", "Shop"))
         End Using
     End Sub
 

@@ -611,6 +611,8 @@ Public Class Parser
                     ExpectOp("(")
                     ParseColumnList(s)
                     ExpectOp(")")
+                    If Accept("ON") Then ParseObjName()
+                    If Accept("TEXTIMAGE_ON") Then ParseObjName()
                 Else
                     ParseAlterTable(s)
                 End If

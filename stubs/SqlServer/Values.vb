@@ -101,6 +101,7 @@ Public Class SqlType
                 If a = "" Then t.Precision = 18
             Case "money", "smallmoney" : t.Precision = 19 : t.Scale = 4
             Case "nvarchar", "varchar", "nchar", "char", "varbinary", "binary"
+                t.Precision = 0
                 If a = "" Then t.Length = If(t.Name.Contains("var"), 30, 1)
             Case "text", "ntext", "image", "xml" : t.Length = -1
         End Select
