@@ -650,7 +650,7 @@ Partial Public Class DDLHistoryTool
     Private Sub runShowHistory()
         Try
             dtHistory = filter.GetHistory()
-        Catch ex As Exception
+        Catch ex As Exception When Not TypeOf ex Is Threading.ThreadAbortException
             historyError = ex
             dtHistory = New System.Data.DataTable
         End Try
