@@ -103,14 +103,15 @@ Public Class DDLHistoryFilter
     End Sub
 
     Private Sub showPicker(ByRef item As MultiSelectType, ByRef link As LinkLabel)
-        Dim picker As New MultiPicker(item)
-        picker.ShowDialog()
-        ' The selection and link text change only on OK; cancelling the picker leaves both as they
-        ' were.
-        If picker.DialogResult = Windows.Forms.DialogResult.OK Then
-            item.SelectedItems = picker.SelectedItems
-            setText(item, link)
-        End If
+        Using picker As New MultiPicker(item)
+            picker.ShowDialog()
+            ' The selection and link text change only on OK; cancelling the picker leaves both as they
+            ' were.
+            If picker.DialogResult = Windows.Forms.DialogResult.OK Then
+                item.SelectedItems = picker.SelectedItems
+                setText(item, link)
+            End If
+        End Using
     End Sub
 
     Private Sub lnkDatabases_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkDatabases.LinkClicked

@@ -207,9 +207,10 @@ Partial Public Class DDLHistoryTool
         If System.IO.File.Exists(rgPath) = False Then
             Dim resp = MessageBox.Show("It appears that the SQL Compare application isn't installed or the path isn't configured correctly.  Would you like to configure this now?", "Configure SQL Compare", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
             If resp = Windows.Forms.DialogResult.Yes Then
-                Dim f As New Settings
-                f.SelectedTab = Settings.SettingsTabs.Tools
-                f.ShowDialog()
+                Using f As New Settings
+                    f.SelectedTab = Settings.SettingsTabs.Tools
+                    f.ShowDialog()
+                End Using
             End If
         End If
         ' The path is read again because the settings dialog may have changed it. If it is still
@@ -372,33 +373,35 @@ Partial Public Class DDLHistoryTool
     End Sub
 
     Private Sub bttnSyncScript_Click(sender As Object, e As EventArgs) Handles bttnSyncScript.Click
-        Dim f As New CodeViewer
-        ' Reads the sync script written by the last successful compare.
-        f.Code = System.IO.File.ReadAllText(redgateSyncScript)
-        f.ShowDialog()
+        Using f As New CodeViewer
+            ' Reads the sync script written by the last successful compare.
+            f.Code = System.IO.File.ReadAllText(redgateSyncScript)
+            f.ShowDialog()
+        End Using
     End Sub
     Private Sub tsbExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsbExport.Click
         Dim node As SQLTreeNode = SqlTree1.SelectedNode
-        Dim f As New ExportConfig
-        f.ExportPath = Common.GetDefaultExportPath()
-        ' The default folder name is the cleaned database name plus a timestamp, for example
-        ' "Sales_" followed by 14 digits.
-        f.ExportFolder = Common.CleanFileName(SqlTree1.SelectedNode.DatabaseName) & "_" & Now.ToString("yyyyMMddHHmmss")
-        f.ShowDialog()
-        If f.DialogResult = Windows.Forms.DialogResult.OK Then
-            Dim exportPath = IO.Path.Combine(f.ExportPath, f.ExportFolder)
-            Dim db As Database = node.GetDatabase()
-            If exportPath.Length > 0 Then
-                If node.IsSnapshotNode Then
-                    ' Exports started from the toolbar pass async True, so the progress form is
-                    ' shown modeless and the method returns straight away.
-                    exportSnapshotDB(node.SnapshotID, node.GetDDLConnectionString, exportPath, node.DatabaseName, True)
-                Else
-                    exportDB(db, exportPath, f.ExportOptions, True)
-                End If
+        Using f As New ExportConfig
+            f.ExportPath = Common.GetDefaultExportPath()
+            ' The default folder name is the cleaned database name plus a timestamp, for example
+            ' "Sales_" followed by 14 digits.
+            f.ExportFolder = Common.CleanFileName(SqlTree1.SelectedNode.DatabaseName) & "_" & Now.ToString("yyyyMMddHHmmss")
+            f.ShowDialog()
+            If f.DialogResult = Windows.Forms.DialogResult.OK Then
+                Dim exportPath = IO.Path.Combine(f.ExportPath, f.ExportFolder)
+                Dim db As Database = node.GetDatabase()
+                If exportPath.Length > 0 Then
+                    If node.IsSnapshotNode Then
+                        ' Exports started from the toolbar pass async True, so the progress form is
+                        ' shown modeless and the method returns straight away.
+                        exportSnapshotDB(node.SnapshotID, node.GetDDLConnectionString, exportPath, node.DatabaseName, True)
+                    Else
+                        exportDB(db, exportPath, f.ExportOptions, True)
+                    End If
 
+                End If
             End If
-        End If
+        End Using
     End Sub
 
 
@@ -415,6 +418,7 @@ Partial Public Class DDLHistoryTool
             p.Show()
         Else
             p.ShowDialog()
+            p.Dispose()
         End If
         ' Only the first recorded error is raised. Errors take priority over a cancel result.
         If p.Errors.Count > 0 Then Throw New Exception(p.Errors(0).Message)
@@ -432,6 +436,7 @@ Partial Public Class DDLHistoryTool
             p.Show()
         Else
             p.ShowDialog()
+            p.Dispose()
         End If
         If p.Errors.Count > 0 Then Throw New Exception(p.Errors(0).Message)
         If p.DialogResult = Windows.Forms.DialogResult.Cancel Then Throw New Exception("Cancelled")

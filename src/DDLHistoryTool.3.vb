@@ -160,9 +160,10 @@ Partial Public Class DDLHistoryTool
             currentVersion = My.Application.Info.Version
 
             If currentVersion.CompareTo(New Version(latestVersion)) < 0 Then
-                Dim frmAbout As New About()
-                frmAbout.LatestVersion = latestVersion
-                frmAbout.ShowDialog()
+                Using frmAbout As New About()
+                    frmAbout.LatestVersion = latestVersion
+                    frmAbout.ShowDialog()
+                End Using
             End If
 
         Catch ex As Exception

@@ -14,9 +14,10 @@ Partial Public Class DDLHistoryTool
         Try
             If Not IO.File.Exists(DiffMergePath) Then
                 If Windows.Forms.MessageBox.Show("It appears that the DiffMerge application isn't installed or the path isn't configured correctly.  Would you like to configure this now?", "Configure DiffMerge", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.Yes Then
-                    Dim Settings As New Settings
-                    Settings.SelectedTab = Settings.SettingsTabs.Tools
-                    Settings.ShowDialog()
+                    Using Settings As New Settings
+                        Settings.SelectedTab = Settings.SettingsTabs.Tools
+                        Settings.ShowDialog()
+                    End Using
                 End If
             End If
 
@@ -86,9 +87,10 @@ Partial Public Class DDLHistoryTool
             Try
                 If Not IO.File.Exists(DiffMergePath) Then
                     If Windows.Forms.MessageBox.Show("It appears that the DiffMerge application isn't installed or the path isn't configured correctly.  Would you like to configure this now?", "Configure DiffMerge", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.Yes Then
-                        Dim Settings As New Settings
-                        Settings.SelectedTab = Settings.SettingsTabs.Tools
-                        Settings.ShowDialog()
+                        Using Settings As New Settings
+                            Settings.SelectedTab = Settings.SettingsTabs.Tools
+                            Settings.ShowDialog()
+                        End Using
                     End If
                 End If
 
@@ -106,22 +108,24 @@ Partial Public Class DDLHistoryTool
 
 
     Private Sub Connect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConnectToolStripMenuItem.Click, tsbConnect.Click
-        Dim SQLConnect As New SQLConnect
-        SQLConnect.ShowDialog()
-        If SQLConnect.DialogResult = Windows.Forms.DialogResult.OK Then
-            SqlTree1.AddConnection(SQLConnect.ConnectionString)
-        End If
+        Using SQLConnect As New SQLConnect
+            SQLConnect.ShowDialog()
+            If SQLConnect.DialogResult = Windows.Forms.DialogResult.OK Then
+                SqlTree1.AddConnection(SQLConnect.ConnectionString)
+            End If
+        End Using
     End Sub
 
     Private Sub tsbFilter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsbFilter.Click, tsbFilter2.Click
-        Dim DDLHistoryFilter As New DDLHistoryFilter
-        DDLHistoryFilter.Filter = filter
-        DDLHistoryFilter.ShowDialog()
+        Using DDLHistoryFilter As New DDLHistoryFilter
+            DDLHistoryFilter.Filter = filter
+            DDLHistoryFilter.ShowDialog()
 
-        If DDLHistoryFilter.DialogResult = Windows.Forms.DialogResult.OK Then
-            filter = DDLHistoryFilter.Filter
-            showHistory()
-        End If
+            If DDLHistoryFilter.DialogResult = Windows.Forms.DialogResult.OK Then
+                filter = DDLHistoryFilter.Filter
+                showHistory()
+            End If
+        End Using
     End Sub
 
     Private Sub tsbRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsbRefresh.Click
@@ -163,8 +167,9 @@ Partial Public Class DDLHistoryTool
     Private Sub SettingsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SettingsToolStripMenuItem.Click
         Dim AlphabetFolders As Boolean = My.Settings.AlphabetFolders
         Dim SchemaFolders As Boolean = My.Settings.SchemaFolders
-        Dim Settings As New Settings
-        Settings.ShowDialog()
+        Using Settings As New Settings
+            Settings.ShowDialog()
+        End Using
         If AlphabetFolders <> My.Settings.AlphabetFolders Or SchemaFolders <> My.Settings.SchemaFolders Then
             'Folder setting changed
             SqlTree1.RefreshTree()
@@ -177,8 +182,9 @@ Partial Public Class DDLHistoryTool
     End Sub
 
     Private Sub AboutToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutToolStripMenuItem.Click
-        Dim About As New About
-        About.ShowDialog()
+        Using About As New About
+            About.ShowDialog()
+        End Using
     End Sub
 
     Private Sub SaveConnectionsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveConnectionsToolStripMenuItem.Click
@@ -248,26 +254,27 @@ Partial Public Class DDLHistoryTool
                 Dim DBName As String = SelectedNode.DatabaseName
                 Dim ServerCnString As String = CType(SelectedNode.GetServer.ConnectionContext, Microsoft.SqlServer.Management.Common.ServerConnection).ConnectionString
 
-                Dim SnapshotProp As New DDLSnapshot
-                SnapshotProp.SnapshotName = DBName & " (" & Now.ToString("yyyy-MM-dd HH:mm") & ")"
-                SnapshotProp.Folder = Now.ToString("yyyy-MM")
-                SnapshotProp.ShowDialog()
-                If SnapshotProp.DialogResult = Windows.Forms.DialogResult.OK Then
-                    Try
-                        Dim ss As New Snapshot(DBName,
-                                               ServerCnString,
-                                               ddlCNString,
-                                               SnapshotProp.SnapshotName,
-                                               SnapshotProp.Folder,
-                                               SnapshotProp.Notes)
-                        Dim PB As New Progress
-                        PB.Text = "Creating snapshot"
-                        Threading.ThreadPool.QueueUserWorkItem(AddressOf ss.CreateSnapshot, PB)
-                        PB.Show()
-                    Catch ex As Exception
-                        MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    End Try
-                End If
+                Using SnapshotProp As New DDLSnapshot
+                    SnapshotProp.SnapshotName = DBName & " (" & Now.ToString("yyyy-MM-dd HH:mm") & ")"
+                    SnapshotProp.Folder = Now.ToString("yyyy-MM")
+                    SnapshotProp.ShowDialog()
+                    If SnapshotProp.DialogResult = Windows.Forms.DialogResult.OK Then
+                        Try
+                            Dim ss As New Snapshot(DBName,
+                                                   ServerCnString,
+                                                   ddlCNString,
+                                                   SnapshotProp.SnapshotName,
+                                                   SnapshotProp.Folder,
+                                                   SnapshotProp.Notes)
+                            Dim PB As New Progress
+                            PB.Text = "Creating snapshot"
+                            Threading.ThreadPool.QueueUserWorkItem(AddressOf ss.CreateSnapshot, PB)
+                            PB.Show()
+                        Catch ex As Exception
+                            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        End Try
+                    End If
+                End Using
             Case Else
                 MessageBox.Show("Invalid node type selected. Please select a server or database node to create a snapshot", "WARNING", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Select

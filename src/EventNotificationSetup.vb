@@ -100,15 +100,16 @@ Public Class EventNotificationSetup
 
     Private Sub lnkEvents_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkEvents.LinkClicked
         ' True means the event list is for database level.
-        Dim ddlFrm As New DDLEvents(_server, (Not _db Is Nothing))
-        ddlFrm.SelectedEvents = _eventtypes
-        ddlFrm.ShowDialog()
-        If ddlFrm.DialogResult = Windows.Forms.DialogResult.OK Then
-            Me.EventTypes = ddlFrm.SelectedEvents
-            ' An empty FOR list would make the CREATE statement invalid, so an empty selection
-            ' switches to Remove, which also disables the link.
-            If Me.EventTypes.Count = 0 Then optRemove.Checked = True
-        End If
+        Using ddlFrm As New DDLEvents(_server, (Not _db Is Nothing))
+            ddlFrm.SelectedEvents = _eventtypes
+            ddlFrm.ShowDialog()
+            If ddlFrm.DialogResult = Windows.Forms.DialogResult.OK Then
+                Me.EventTypes = ddlFrm.SelectedEvents
+                ' An empty FOR list would make the CREATE statement invalid, so an empty selection
+                ' switches to Remove, which also disables the link.
+                If Me.EventTypes.Count = 0 Then optRemove.Checked = True
+            End If
+        End Using
     End Sub
 
     Private Sub optRemove_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optRemove.CheckedChanged
@@ -145,10 +146,11 @@ Public Class EventNotificationSetup
     End Sub
 
     Private Sub bttnPreview_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bttnPreview.Click
-        Dim preview As New CodeViewer
-        preview.Code = getCommandText()
-        preview.IsReadOnly = True
-        preview.ShowDialog()
+        Using preview As New CodeViewer
+            preview.Code = getCommandText()
+            preview.IsReadOnly = True
+            preview.ShowDialog()
+        End Using
     End Sub
 
     ''' <summary>

@@ -90,12 +90,13 @@ Public Class ExportConfig
 	End Sub
 
 	Private Sub bttnOpenQCTempPath_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bttnOpenQCTempPath.Click
-		Dim diagBrowseFolder As New FolderBrowserDialog
-		diagBrowseFolder.ShowDialog()
-		' A new dialog starts with an empty SelectedPath, so cancelling leaves txtPath as it was.
-		If diagBrowseFolder.SelectedPath.Length > 0 Then
-			txtPath.Text = diagBrowseFolder.SelectedPath
-		End If
+		Using diagBrowseFolder As New FolderBrowserDialog
+			diagBrowseFolder.ShowDialog()
+			' A new dialog starts with an empty SelectedPath, so cancelling leaves txtPath as it was.
+			If diagBrowseFolder.SelectedPath.Length > 0 Then
+				txtPath.Text = diagBrowseFolder.SelectedPath
+			End If
+		End Using
 	End Sub
 
 	Private Sub txtPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtPath.TextChanged

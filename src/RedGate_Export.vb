@@ -16,12 +16,13 @@ Public Class RedGate_Export
     End Sub
 
     Private Sub bttnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bttnBrowse.Click
-        Dim myDialog As New FolderBrowserDialog
-        myDialog.SelectedPath = txtFolder.Text
-        myDialog.ShowDialog()
-        If myDialog.SelectedPath IsNot Nothing Then
-            txtFolder.Text = myDialog.SelectedPath
-        End If
+        Using myDialog As New FolderBrowserDialog
+            myDialog.SelectedPath = txtFolder.Text
+            myDialog.ShowDialog()
+            If myDialog.SelectedPath IsNot Nothing Then
+                txtFolder.Text = myDialog.SelectedPath
+            End If
+        End Using
     End Sub
 
     Private Sub RedGate_Export_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

@@ -460,36 +460,40 @@ Public Class SQLTree
 
     Private Sub mnuSetup_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSetup.Click
         Dim serverNode = SelectedNode.GetServerNode()
-        Dim f As New SetupWizard(CType(serverNode.Tag, Server))
-        If f.ShowDialog() = DialogResult.OK Then refreshServer(serverNode)
+        Using f As New SetupWizard(CType(serverNode.Tag, Server))
+            If f.ShowDialog() = DialogResult.OK Then refreshServer(serverNode)
+        End Using
     End Sub
 
     Private Sub mnuEventNotification_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuEventNotification.Click
         Dim node = SelectedNode
-        Dim f As New EventNotificationSetup(node.GetServer(), If(node.NodeType = SQLTreeNode.NodeTypes.Database, node.GetDatabase(), Nothing))
-        If f.ShowDialog() = DialogResult.OK Then setTrackingStatus(node.GetServerNode())
+        Using f As New EventNotificationSetup(node.GetServer(), If(node.NodeType = SQLTreeNode.NodeTypes.Database, node.GetDatabase(), Nothing))
+            If f.ShowDialog() = DialogResult.OK Then setTrackingStatus(node.GetServerNode())
+        End Using
     End Sub
 
     Private Sub mnuEditSnapshot_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuEditSnapshot.Click
         Dim node = SelectedNode
-        Dim f As New EditSnapshot(node.SnapshotID, node.GetDDLConnectionString())
-        If f.ShowDialog() = DialogResult.OK Then
-            Dim folder = CType(node.Parent.Parent, SQLTreeNode)
-            folder.Nodes.Clear()
-            fillSnapshotFolder(folder)
-            folder.ExpandAll()
-        End If
+        Using f As New EditSnapshot(node.SnapshotID, node.GetDDLConnectionString())
+            If f.ShowDialog() = DialogResult.OK Then
+                Dim folder = CType(node.Parent.Parent, SQLTreeNode)
+                folder.Nodes.Clear()
+                fillSnapshotFolder(folder)
+                folder.ExpandAll()
+            End If
+        End Using
     End Sub
 
     Private Sub mnuRedGateExport_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuRedGateExport.Click
         Dim node = SelectedNode
         Dim csb As New SqlConnectionStringBuilder(node.GetContextConnectionString())
-        Dim f As New RedGate_Export With {.ServerName = node.GetServer().Name, .DatabaseName = node.DatabaseName}
-        If Not csb.IntegratedSecurity Then
-            f.UserName = csb.UserID
-            f.Password = csb.Password
-        End If
-        f.ShowDialog()
+        Using f As New RedGate_Export With {.ServerName = node.GetServer().Name, .DatabaseName = node.DatabaseName}
+            If Not csb.IntegratedSecurity Then
+                f.UserName = csb.UserID
+                f.Password = csb.Password
+            End If
+            f.ShowDialog()
+        End Using
     End Sub
 
     ''' <summary>

@@ -91,23 +91,25 @@ Public Class Settings
     End Sub
 
     Private Sub bttnOpenQCTempPath_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bttnOpenQCTempPath.Click
-        Dim frm As New FolderBrowserDialog
-        frm.SelectedPath = txtQuickCompareTemp.Text
-        frm.ShowDialog()
-        ' ShowDialog's result is not checked. On cancel SelectedPath still holds the path assigned
-        ' above.
-        If frm.SelectedPath.Length > 0 Then
-            txtQuickCompareTemp.Text = frm.SelectedPath
-        End If
+        Using frm As New FolderBrowserDialog
+            frm.SelectedPath = txtQuickCompareTemp.Text
+            frm.ShowDialog()
+            ' ShowDialog's result is not checked. On cancel SelectedPath still holds the path assigned
+            ' above.
+            If frm.SelectedPath.Length > 0 Then
+                txtQuickCompareTemp.Text = frm.SelectedPath
+            End If
+        End Using
     End Sub
 
     Private Sub bttnExportPath_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bttnExportPath.Click
-        Dim frm As New FolderBrowserDialog
-        frm.SelectedPath = txtExportPath.Text
-        frm.ShowDialog()
-        If frm.SelectedPath.Length > 0 Then
-            txtExportPath.Text = frm.SelectedPath
-        End If
+        Using frm As New FolderBrowserDialog
+            frm.SelectedPath = txtExportPath.Text
+            frm.ShowDialog()
+            If frm.SelectedPath.Length > 0 Then
+                txtExportPath.Text = frm.SelectedPath
+            End If
+        End Using
     End Sub
 
     Private Sub chkAlphabetFolders_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkAlphabetFolders.CheckedChanged
@@ -123,26 +125,27 @@ Public Class Settings
     ''' Directory.Exists then returns False.
     ''' </summary>
     Private Sub browseAppPath(ByVal txt As TextBox)
-        Dim frm As New OpenFileDialog
-        If txt.Text.Length > 0 Then
-            Dim path As String
-            Dim file As String
+        Using frm As New OpenFileDialog
+            If txt.Text.Length > 0 Then
+                Dim path As String
+                Dim file As String
 
-            path = IO.Path.GetDirectoryName(txt.Text)
-            file = IO.Path.GetFileName(txt.Text)
+                path = IO.Path.GetDirectoryName(txt.Text)
+                file = IO.Path.GetFileName(txt.Text)
 
-            If (IO.Directory.Exists(path)) Then
-                frm.InitialDirectory = path
+                If (IO.Directory.Exists(path)) Then
+                    frm.InitialDirectory = path
+                End If
+
+                frm.FileName = file
+
             End If
-
-            frm.FileName = file
-
-        End If
-        frm.Filter = "Applications|*.EXE"
-        frm.ShowDialog()
-        If frm.FileName.Length > 0 Then
-            txt.Text = frm.FileName
-        End If
+            frm.Filter = "Applications|*.EXE"
+            frm.ShowDialog()
+            If frm.FileName.Length > 0 Then
+                txt.Text = frm.FileName
+            End If
+        End Using
     End Sub
 
     Private Sub bttnRedGateDownload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bttnRedGateDownload.Click

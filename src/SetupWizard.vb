@@ -68,22 +68,23 @@ Public Class SetupWizard
 
     Private Sub bttnPreview_Click(ByVal sender As Object, ByVal e As EventArgs) Handles bttnPreview.Click
 
-        Dim cv As New CodeViewer
-        Dim sb As New StringBuilder
+        Using cv As New CodeViewer
+            Dim sb As New StringBuilder
 
-        sb.AppendLine("--Create Database Script")
-        sb.AppendLine(GetCreateDB())
-        sb.AppendLine("GO")
-        sb.AppendLine("--Create Objects Script")
-        sb.AppendLine("GO")
-        ' The real run has no USE line; it runs the install script on the database object instead.
-        sb.AppendLine("USE [zzCodeHistory]")
-        sb.AppendLine("GO")
-        sb.AppendLine(getInstallSQL)
+            sb.AppendLine("--Create Database Script")
+            sb.AppendLine(GetCreateDB())
+            sb.AppendLine("GO")
+            sb.AppendLine("--Create Objects Script")
+            sb.AppendLine("GO")
+            ' The real run has no USE line; it runs the install script on the database object instead.
+            sb.AppendLine("USE [zzCodeHistory]")
+            sb.AppendLine("GO")
+            sb.AppendLine(getInstallSQL)
 
-        cv.Code = sb.ToString
+            cv.Code = sb.ToString
 
-        cv.ShowDialog()
+            cv.ShowDialog()
+        End Using
 
     End Sub
 

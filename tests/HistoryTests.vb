@@ -60,15 +60,32 @@ Public Class HistoryTests
 
     <Fact>
     Public Sub Install_PreviewsAndCreatesTheHistoryDatabaseOnce()
-        Using wizard As New SetupWizard(smoServer)
-            Dim preview = Answering(Sub() Click(wizard, "bttnPreview_Click")).Single()
-            Assert.Contains("CREATE DATABASE [zzCodeHistory]", preview)
-            Assert.Contains("CREATE PROCEDURE zzCodeHistory.Version_Get", preview)
-        End Using
-        Install()
         Dim tree As New SQLTree()
         tree.AddConnection(server.ConnectionString())
         Dim serverNode = Expand(tree, "127.0.0.1," & server.Port)
+        SelectNode(tree, serverNode)
+        Dim dialogs As New List(Of Form)
+        Dim shown = Answering(Sub() Click(tree, "mnuSetup_Click"), onDialog:=
+            Sub(f)
+                If dialogs.Contains(f) Then Return
+                dialogs.Add(f)
+                If TypeOf f Is CodeViewer Then
+                    f.DialogResult = DialogResult.OK
+                Else
+                    f.BeginInvoke(New Action(
+                        Sub()
+                            Click(f, "bttnPreview_Click")
+                            Click(f, "bttnCreateDatabase_Click")
+                        End Sub))
+                End If
+            End Sub)
+        Assert.Contains(shown, Function(t) t.Contains("CREATE DATABASE [zzCodeHistory]") AndAlso t.Contains("CREATE PROCEDURE zzCodeHistory.Version_Get"))
+        Assert.Contains("Database created successfully", shown)
+        ' The wizard and its preview are disposed, not left to the finalizer.
+        Assert.Equal({"SetupWizard", "CodeViewer"}, dialogs.Select(Function(f) f.GetType().Name))
+        Assert.All(dialogs, Sub(f) Assert.True(f.IsDisposed))
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
         Assert.True(serverNode.HasSupportedCodeHistoryDB)
         Assert.Equal(1, serverNode.DatabaseVersion)
         Assert.Contains("DDL Snapshots", serverNode.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text))
