@@ -16,6 +16,9 @@ Public Class AbortableBackgroundWorker
             e.Cancel = True
             ' Cancels the abort; otherwise the exception rethrows at the end of this Catch.
             Thread.ResetAbort()
+        Finally
+            ' Once the work is done, the pool thread may run other work; Abort must not reach it.
+            workerThread = Nothing
         End Try
     End Sub
 

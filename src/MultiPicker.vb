@@ -17,6 +17,7 @@ Public Class MultiPicker
             For Each item As String In chkItems.CheckedItems
                selection.Add(item)
             Next
+            selection.AddRange(removedItems)
          End If
          Return selection
       End Get
@@ -25,7 +26,7 @@ Public Class MultiPicker
    Public ReadOnly Property IsAllItemsSelected() As Boolean
       Get
          ' Compares against the full item list, not the rows the search currently shows.
-         If chkItems.CheckedItems.Count = multiSelectObj.AllItems.Count Then
+         If chkItems.CheckedItems.Count + removedItems.Count = multiSelectObj.AllItems.Count Then
             Return True
          Else
             Return False
@@ -87,12 +88,15 @@ Public Class MultiPicker
    End Sub
 
    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+      ' removedItems keeps the checked items the search hides, so each item keeps its checkmark.
+      removedItems.AddRange(chkItems.CheckedItems)
       chkItems.Items.Clear()
       Dim searchStr As String = txtSearch.Text
       For Each item As String In multiSelectObj.AllItems
          ' Case-insensitive substring match. An empty search shows every item.
          If item.ToUpper.Contains(searchStr.ToUpper) Then
-            chkItems.Items.Add(item)
+            chkItems.Items.Add(item, removedItems.Contains(item))
+            removedItems.Remove(item)
          End If
       Next
       chkItems.Enabled = True

@@ -143,6 +143,26 @@ Public Class HistoryTests
     End Sub
 
     <Fact>
+    Public Sub HistoryQuery_AbortedAfterItsWorkIsDoneLeavesItsThreadAlone()
+        Dim worker As New AbortableBackgroundWorker()
+        Dim worked As New Threading.ManualResetEvent(False), aborted As New Threading.ManualResetEvent(False)
+        Dim survived As Boolean
+        Dim thread As New Threading.Thread(
+            Sub()
+                [Call](worker, "OnDoWork", New ComponentModel.DoWorkEventArgs(Nothing))
+                worked.Set()
+                aborted.WaitOne()
+                survived = True
+            End Sub)
+        thread.Start()
+        worked.WaitOne()
+        worker.Abort()
+        aborted.Set()
+        thread.Join()
+        Assert.True(survived)
+    End Sub
+
+    <Fact>
     Public Sub Paging_MovesBetweenPagesOfThePageSize()
         Install()
         Notify(Nothing)
@@ -189,6 +209,12 @@ Public Class HistoryTests
                 [Call](picker, "lnkNone_LinkClicked", picker, New LinkLabelLinkClickedEventArgs(Nothing))
                 Field(Of CheckedListBox)(picker, "chkItems").SetItemChecked(1, True)
                 Assert.Equal({"CREATE_TABLE"}, picker.SelectedItems.Cast(Of String)())
+                ' A search, and clearing it, keep the checkmarks of the items it hides and shows.
+                For Each search In {"ALTER", ""}
+                    Field(Of TextBox)(picker, "txtSearch").Text = search
+                    [Call](picker, "Timer1_Tick", picker, EventArgs.Empty)
+                    Assert.Equal({"CREATE_TABLE"}, picker.SelectedItems.Cast(Of String)())
+                Next
                 [Call](picker, "lnkInvert_LinkClicked", picker, New LinkLabelLinkClickedEventArgs(Nothing))
                 filter.EventTypes.SelectedItems = picker.SelectedItems
             End Using
