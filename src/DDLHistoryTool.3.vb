@@ -90,7 +90,7 @@ Partial Public Class DDLHistoryTool
 
         Dim srv As Server = SqlTree1.SelectedNode().GetServer()
 
-        Dim db As New Database(srv, dbName)
+        Dim db As Database = srv.Databases(dbName)
 
         Try
             Dim SqlObj As Object

@@ -291,6 +291,8 @@ Namespace Smo
         Private ReadOnly _collections As New Dictionary(Of String, Object)
 
         Private Function Collection(Of T As {SqlSmoObject, New})(key As String, sql As String) As SmoCollection(Of T)
+            ' A Database made with New and not read from the server is one being created: it holds no objects.
+            If Row Is Nothing Then Return New SmoCollection(Of T)(Function() New List(Of T)())
             If Not _collections.ContainsKey(key) Then _collections(key) = New SmoCollection(Of T)(Function() Load(Of T)(sql))
             Return CType(_collections(key), SmoCollection(Of T))
         End Function
