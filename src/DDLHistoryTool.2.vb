@@ -232,6 +232,7 @@ Partial Public Class DDLHistoryTool
 
         rootPath = Path.Combine(Common.GetAppTempStoragePath(), Now.ToString("yyyyMMddHHmmss"))
         Dim exportPath As String
+        Try
         If Node.IsSnapshotNode Then
             If Not snapshotDB Is Nothing AndAlso Node.SnapshotID = snapshotDB.SnapshotID Then
                 MessageBox.Show("Nothing to compare - same database", My.Application.Info.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -284,8 +285,6 @@ Partial Public Class DDLHistoryTool
         sb.AppendFormat(" /OutputProject:""{0}""", projectFilePath)
         sb.AppendFormat(" /ScriptFile:""{0}""", sqlSyncFilePath)
         sb.Append(" /include:identical")      'include identical objects in the report
-
-        Try
 
             Dim proc As New Process
             ' Start here is Process.Start, through the imported Process type. The object created

@@ -167,14 +167,14 @@ Public Class ExportDDL
 
 
         For Each function1 As UserDefinedFunction In db.UserDefinedFunctions
-            If Not function1.IsSystemObject Then
+            If Not function1.IsEncrypted And Not function1.IsSystemObject Then
                 publishable += 1
             End If
         Next
         callback.Begin(count, publishable)
         For Each function1 As UserDefinedFunction In db.UserDefinedFunctions
             If callback.IsAborting Then Exit For
-            If Not function1.IsSystemObject Then
+            If Not function1.IsEncrypted And Not function1.IsSystemObject Then
                 Dim scriptText = Common.GetScript(function1)
                 writeFile(function1.Schema & "." & function1.Name & ".sql", path, scriptText)
                 If callback.IsAborting Then Exit For
@@ -199,7 +199,7 @@ Public Class ExportDDL
         callback.Begin(count, publishable)
         For Each view As View In db.Views
             If callback.IsAborting Then Exit For
-            If Not view.IsSystemObject Then
+            If Not view.IsEncrypted And Not view.IsSystemObject Then
                 Dim scriptText = Common.GetScript(view)
                 writeFile(view.Schema & "." & view.Name & ".sql", path, scriptText)
                 If callback.IsAborting Then Exit For
@@ -247,6 +247,7 @@ Public Class ExportDDL
                 publishable += 1
             End If
         Next
+        callback.Begin(count, publishable)
         For Each trigger As DatabaseDdlTrigger In db.Triggers
             If Not trigger.IsEncrypted And Not trigger.IsSystemObject Then
                 Dim scriptText = Common.GetScript(trigger)
@@ -416,7 +417,7 @@ Public Class ExportDDL
         ' One progress range spans all four collections, and count keeps climbing across the loops
         ' below. For example, 3 data types, 2 table types, 0 CLR types and 1 XML collection give a
         ' range of 6.
-        Dim total As Integer = db.UserDefinedTypes.Count + db.UserDefinedTableTypes.Count + db.UserDefinedDataTypes.Count + db.XmlSchemaCollections.Count
+        Dim total As Integer = db.UserDefinedTypes.Count + If(db.Parent.VersionMajor >= 10, db.UserDefinedTableTypes.Count, 0) + db.UserDefinedDataTypes.Count + db.XmlSchemaCollections.Count
         Dim publishable As Integer = 0
 
         ' Data types, table types and CLR types share this folder. Only XML schema collections get

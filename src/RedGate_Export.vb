@@ -52,7 +52,7 @@ Public Class RedGate_Export
             Throw New Exception("Please enter a name for the export")
         End If
 
-        If txtName.Text.IndexOfAny(Path.GetInvalidPathChars()) >= 0 Then
+        If txtName.Text.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0 Then
             Throw New Exception("Name contains invalid path characters")
         End If
 
@@ -81,8 +81,8 @@ Public Class RedGate_Export
         End If
 
         ' This runs after the ".snp" suffix is added, so for a snapshot it tests the final path
-        ' with its extension.
-        If Directory.Exists(exportPath) Then
+        ' with its extension. A scripts folder is a directory; a snapshot is a file.
+        If Directory.Exists(exportPath) OrElse File.Exists(exportPath) Then
             Throw New Exception("The export name already exists in the specified path")
         End If
 
@@ -94,13 +94,14 @@ Public Class RedGate_Export
         process.WaitForExit()
         Dim _exitCode As Integer
         _exitCode = process.ExitCode
+        process.Dispose()
 
         ' A zero exit code means success. Any other code becomes an exception that bttnOK_Click
         ' shows, and the dialog stays open.
         If _exitCode = 0 Then
             Exit Sub
         Else
-            Throw New Exception("Error running SQL Compare command line.  Exit Code:" & process.ExitCode)
+            Throw New Exception("Error running SQL Compare command line.  Exit Code:" & _exitCode)
         End If
 
     End Sub

@@ -41,12 +41,19 @@ CREATE USER reporter WITHOUT LOGIN", db)
     Private Shared ReadOnly SqlComparePath As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(ExportCompareTests).Assembly.Location), "..", "..", "..", "..", "stubs", "SqlCompare", "bin", "Debug", "net48", "SqlCompare.exe"))
 
     ''' <summary>Clicks the Quick Compare item of the selected node that starts with the text; the progress windows close by themselves.</summary>
-    Private Function QuickCompare(node As SQLTreeNode, item As String) As List(Of String)
+    Private Function QuickCompare(node As SQLTreeNode, item As String, Optional cancelExport As Boolean = False) As List(Of String)
         SelectNode(tree, node)
         Click(tree, "mnuQuickCompare_DropDownOpening")
         Dim menu = Field(Of ToolStripMenuItem)(tree, "mnuQuickCompare")
         Dim target = menu.DropDownItems.Cast(Of ToolStripItem)().First(Function(i) i.Text.StartsWith(item))
-        Return Answering(Sub() target.PerformClick(), onDialog:=Sub(f) If Not TypeOf f Is Progress Then f.DialogResult = DialogResult.OK).Where(Function(t) Not t.StartsWith("Exporting")).ToList()
+        Return Answering(Sub() target.PerformClick(), onDialog:=
+            Sub(f)
+                If Not TypeOf f Is Progress Then
+                    f.DialogResult = DialogResult.OK
+                ElseIf cancelExport Then
+                    Click(f, "bttnCancel_Click")
+                End If
+            End Sub).Where(Function(t) Not t.StartsWith("Exporting")).ToList()
     End Function
 
     Private Function Snapshot() As Integer
@@ -71,6 +78,9 @@ CREATE USER reporter WITHOUT LOGIN", db)
 
     <Fact>
     Public Sub ExportLiveDatabase_WritesEachObjectIntoItsTypeFolder()
+        server.Run("CREATE VIEW dbo.Hidden WITH ENCRYPTION AS SELECT OrderID FROM dbo.Orders
+GO
+CREATE FUNCTION dbo.HiddenCount () RETURNS int WITH ENCRYPTION AS BEGIN RETURN 1 END", "Shop")
         SelectNode(tree, Expand(tree, serverName, "Shop"))
         Dim exportRoot = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(exportRoot)
@@ -84,6 +94,9 @@ CREATE USER reporter WITHOUT LOGIN", db)
         Assert.Contains("CREATE PROCEDURE dbo.GetOrders", File.ReadAllText(Path.Combine(exportRoot, "live", "Stored Procedures", "dbo.GetOrders.sql")))
         Assert.Contains("CREATE TABLE [dbo].[Orders]", File.ReadAllText(Path.Combine(exportRoot, "live", "Tables", "dbo.Orders.sql")))
         Assert.True(File.Exists(Path.Combine(exportRoot, "live", "Security", "Users", "reporter.sql")))
+        ' Encrypted views and functions have no script to export.
+        Assert.Empty(Directory.GetFiles(Path.Combine(exportRoot, "live", "Views"), "dbo.Hidden*"))
+        Assert.Empty(Directory.GetFiles(Path.Combine(exportRoot, "live", "Functions")))
     End Sub
 
     <Fact>
@@ -134,6 +147,9 @@ CREATE USER reporter WITHOUT LOGIN", db)
         File.Delete(Path.ChangeExtension(project, ".html"))
         Click(form, "bttnOpenRedGateProject_Click")
         Pump(Function() File.Exists(Path.ChangeExtension(project, ".html")))
+
+        Snapshot()
+        Assert.Equal({"Cancelled"}, QuickCompare(Expand(tree, serverName, "Shop2"), "Snapshot: ", cancelExport:=True))
     End Sub
 
     <Fact>
@@ -153,7 +169,7 @@ CREATE USER reporter WITHOUT LOGIN", db)
             Field(Of RadioButton)(dialog, "optSnapshot").Checked = True
             Assert.Empty(Answering(Sub() Click(dialog, "bttnOK_Click")))
             Assert.Contains("dbo.GetOrders", File.ReadAllText(Path.Combine(folder, "scripts.snp")))
-            Assert.Equal({"Error running SQL Compare command line.  Exit Code:74"}, Answering(Sub() Click(dialog, "bttnOK_Click")))
+            Assert.Equal({"The export name already exists in the specified path"}, Answering(Sub() Click(dialog, "bttnOK_Click")))
         End Using
     End Sub
 End Class

@@ -105,7 +105,7 @@ Partial Public Class Engine
                     End Function))
             Case "sql_modules", "all_sql_modules"
                 Return MakeSet("object_id i,definition t,uses_ansi_nulls b,uses_quoted_identifier b,is_schema_bound b,execute_as_principal_id i",
-                    db.Objects.Where(Function(o) o.Definition IsNot Nothing AndAlso o.TypeCode <> "").Select(Function(o) New Object() {o.Id, o.Definition, True, True, False, Nothing}))
+                    db.Objects.Where(Function(o) o.Definition IsNot Nothing AndAlso o.TypeCode <> "").Select(Function(o) New Object() {o.Id, If(o.Opt.ContainsKey("ENCRYPTION"), Nothing, o.Definition), True, True, False, Nothing}))
             Case "server_sql_modules"
                 Return MakeSet("object_id i,definition t,uses_ansi_nulls b,uses_quoted_identifier b,execute_as_principal_id i",
                     ServerObjects.Where(Function(o) o.Kind = "TRIGGER").Select(Function(o) New Object() {o.Id, o.Definition, True, True, Nothing}))

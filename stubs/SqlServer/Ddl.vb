@@ -135,6 +135,8 @@ Partial Public Class Engine
                 obj.Opt("PARAMS") = s.Params
                 If s.Kind = "TRIGGER" Then obj.ParentId = target.Id : obj.Items = s.Items
                 If s.Opt.ContainsKey("INSTEAD") Then obj.Opt("INSTEAD") = True
+                obj.Opt.Remove("ENCRYPTION")
+                If s.Opt.ContainsKey("ENCRYPTION") Then obj.Opt("ENCRYPTION") = True
                 Dim check = ModuleOf(obj)
             Case "SYNONYM"
                 obj.TypeCode = "SN"

@@ -550,7 +550,7 @@ Public Class Parser
                     Loop While AcceptOp(",")
                 End If
                 If paren Then ExpectOp(")")
-                SkipModuleOptions()
+                SkipModuleOptions(s)
                 Accept("FOR") : Accept("REPLICATION")
                 Expect("AS")
                 Return FinishModule(s, start)
@@ -573,13 +573,13 @@ Public Class Parser
                     s.Opt("TYPE") = "FN"
                     s.Opt("RETURNS") = ParseType()
                 End If
-                SkipModuleOptions()
+                SkipModuleOptions(s)
                 Accept("AS")
                 Return FinishModule(s, start)
             Case "VIEW"
                 s.Name = ParseObjName()
                 If Peek().IsOp("(") Then SkipParens()
-                SkipModuleOptions()
+                SkipModuleOptions(s)
                 Expect("AS")
                 Return FinishModule(s, start)
             Case "TRIGGER"
@@ -592,7 +592,7 @@ Public Class Parser
                 Else
                     s.OnName = ParseObjName()
                 End If
-                SkipModuleOptions()
+                SkipModuleOptions(s)
                 If Accept("INSTEAD") Then
                     Expect("OF") : s.Opt("INSTEAD") = True
                 ElseIf Not Accept("FOR", "AFTER") Then
@@ -751,13 +751,13 @@ Public Class Parser
         Return s
     End Function
 
-    Private Sub SkipModuleOptions()
+    Private Sub SkipModuleOptions(s As DdlStmt)
         If Not Accept("WITH") Then Return
         Do
             If Accept("EXECUTE", "EXEC") Then
                 Expect("AS") : NextTok()
-            Else
-                Ident()
+            ElseIf String.Equals(Ident(), "ENCRYPTION", StringComparison.OrdinalIgnoreCase) Then
+                s.Opt("ENCRYPTION") = True
             End If
         Loop While AcceptOp(",")
     End Sub
