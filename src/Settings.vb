@@ -141,8 +141,7 @@ Public Class Settings
 
             End If
             frm.Filter = "Applications|*.EXE"
-            frm.ShowDialog()
-            If frm.FileName.Length > 0 Then
+            If frm.ShowDialog() = Windows.Forms.DialogResult.OK AndAlso frm.FileName.Length > 0 Then
                 txt.Text = frm.FileName
             End If
         End Using

@@ -154,6 +154,7 @@ CREATE PROCEDURE dbo.GetCustomer @ID int AS SELECT Name FROM dbo.Customer WHERE 
             Field(Of CheckBox)(dialog, "chkSchemaFolders").Checked = False
             Field(Of CheckBox)(dialog, "chkAlphabetFolders").Checked = True
             Field(Of TextBox)(dialog, "txtSSMSPath").Text = "/usr/bin/ssms"
+            Answering(Sub() Click(dialog, "bttnOpenSSMS_Click"), DialogResult.Cancel)
             Click(dialog, "bttnOK_Click")
         End Using
         Assert.Equal(30, AppSettings.PageSize)
