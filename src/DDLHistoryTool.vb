@@ -140,7 +140,7 @@ Partial Public Class DDLHistoryTool
             Dim ServerName As String = SqlTree1.SelectedNode.GetServer.Name
             DBName = SqlTree1.SelectedNode.DatabaseName
 
-            Dim TempFile As String = IO.Path.GetTempFileName & ".sql"
+            Dim TempFile As String = getTempFileName(lblTSQL.Text)
 
             IO.File.WriteAllText(TempFile, txtCode1.Text)
             SSMSArgs = """" & TempFile & """"

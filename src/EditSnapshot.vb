@@ -24,11 +24,11 @@ Public Class EditSnapshot
 
         dt = Common.getSnapshotInfoDT(_snapshotID, _ddlConnectionString)
 
-        ' Expects a row for the ID. A missing row or a null column throws here, out of the
-        ' constructor.
-        txtNotes.Text = dt.Rows(0)("Notes")
+        ' Expects a row for the ID. A missing row throws here, out of the constructor; a null
+        ' notes or folder column shows as empty.
+        txtNotes.Text = dt.Rows(0)("Notes").ToString()
         txtSnapshotName.Text = dt.Rows(0)("SnapshotName")
-        ddlFolder.Text = dt.Rows(0)("Folder")
+        ddlFolder.Text = dt.Rows(0)("Folder").ToString()
 
     End Sub
 

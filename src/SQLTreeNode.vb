@@ -969,7 +969,7 @@ Public Class SQLTreeNode
         Select Case _nodeType
 
             Case NodeTypes.Server
-                ImageIndex = CInt(TreeIconImages.Server)
+                ImageIndex = CInt(If(_hasCodeHistoryDB, TreeIconImages.CodeHistoryServer, TreeIconImages.Server))
 
             Case NodeTypes.Database
 

@@ -43,7 +43,7 @@ Dim _notes As String
 ''' <summary>
 ''' The number of steps shown to the user in " (n of total)" progress text.
 ''' </summary>
-Dim totalParts As Integer = 15
+Dim totalParts As Integer = 17
 Dim currentPart As Integer = 1
 
 
@@ -417,6 +417,7 @@ Private Sub getDatabaseTriggerSnapshot()
         End If
     Next
 
+    callback.Begin(prog, progAmt)
     total = 0
 
 
@@ -849,7 +850,7 @@ End Sub
 
 Private Sub getUserDefinedTableTypeSnapshot()
 
-    db.UserDefinedDataTypes.Refresh()
+    db.UserDefinedTableTypes.Refresh()
 
     Dim total As Integer = db.UserDefinedTableTypes.Count
     Dim num As Integer
@@ -880,7 +881,7 @@ End Sub
 
 Private Sub getXMLSchemaCollections()
 
-    db.UserDefinedDataTypes.Refresh()
+    db.XmlSchemaCollections.Refresh()
 
     Dim total As Integer = db.XmlSchemaCollections.Count
     Dim num As Integer
@@ -913,7 +914,7 @@ End Sub
 
 Private Sub getUserDefinedTypeSnapshot()
 
-    db.UserDefinedDataTypes.Refresh()
+    db.UserDefinedTypes.Refresh()
 
     Dim total As Integer = db.UserDefinedTypes.Count
     Dim num As Integer
