@@ -240,30 +240,21 @@ Namespace Smo
             End Get
         End Property
 
-        Private Function Prop(column As String) As Object
-            If Row Is Nothing Then
-                Dim found = _server.Databases(Name)
-                If found Is Nothing Then Return Nothing
-                Init(Me, found.Row)
-            End If
-            Return Value(column)
-        End Function
-
         Public ReadOnly Property IsAccessible As Boolean
             Get
-                Return CStr(If(Prop("state_desc"), "")) = "ONLINE"
+                Return CStr(If(Value("state_desc"), "")) = "ONLINE"
             End Get
         End Property
 
         Public ReadOnly Property IsDatabaseSnapshot As Boolean
             Get
-                Return Prop("source_database_id") IsNot Nothing
+                Return Value("source_database_id") IsNot Nothing
             End Get
         End Property
 
         Public ReadOnly Property ServiceBrokerGuid As Guid
             Get
-                Return CType(If(Prop("service_broker_guid"), Guid.Empty), Guid)
+                Return CType(If(Value("service_broker_guid"), Guid.Empty), Guid)
             End Get
         End Property
 
