@@ -102,6 +102,7 @@ Partial Public Class DDLHistoryTool
     Friend WithEvents tsbRefreshTable As System.Windows.Forms.ToolStripButton
     Friend WithEvents picLogo As System.Windows.Forms.PictureBox
     Friend WithEvents bwVersionCheck As System.ComponentModel.BackgroundWorker
+    Private WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
 
     Dim filter As DDLCodeHistoryFilter
     Private snapshotImage As Image = My.Resources.camera1
