@@ -3,7 +3,7 @@ Imports Microsoft.SqlServer.Management.Smo
 Imports Microsoft.SqlServer.Management.Common
 
 ''' <summary>
-''' Export of a live database, Quick Compare, and Red Gate SQL Compare (jobs 15-17).
+''' Export of a live database, Quick Compare, and Red Gate SQL Compare.
 ''' </summary>
 Public Class ExportCompareTests
     Private ReadOnly server As New TestServer()

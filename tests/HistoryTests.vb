@@ -3,7 +3,7 @@ Imports Microsoft.SqlServer.Management.Smo
 Imports Microsoft.SqlServer.Management.Common
 
 ''' <summary>
-''' The code history database, event notifications and the DDL history grid (jobs 4-10).
+''' The code history database, event notifications and the DDL history grid.
 ''' </summary>
 Public Class HistoryTests
     Private ReadOnly server As New TestServer()

@@ -3,7 +3,7 @@ Imports Microsoft.SqlServer.Management.Smo
 Imports Microsoft.SqlServer.Management.Common
 
 ''' <summary>
-''' Recycle bins of dropped objects and databases (job 18).
+''' Recycle bins of dropped objects and databases.
 ''' </summary>
 Public Class RecycleBinTests
     Private ReadOnly server As New TestServer()

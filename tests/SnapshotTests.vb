@@ -3,7 +3,7 @@ Imports Microsoft.SqlServer.Management.Smo
 Imports Microsoft.SqlServer.Management.Common
 
 ''' <summary>
-''' DDL snapshots: create, browse, report, history, edit and export (jobs 13-15).
+''' DDL snapshots: create, browse, report, history, edit and export.
 ''' </summary>
 Public Class SnapshotTests
     Private ReadOnly server As New TestServer()

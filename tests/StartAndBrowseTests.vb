@@ -1,7 +1,7 @@
 Imports SQLCodeHistoryTool
 
 ''' <summary>
-''' Start, connect, the tree, live scripts, settings and the code panes (jobs 1-3, 11, 12, 19, 20).
+''' Start, connect, the tree, live scripts, settings and the code panes.
 ''' </summary>
 Public Class StartAndBrowseTests
     Private ReadOnly server As New TestServer()
