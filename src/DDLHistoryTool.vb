@@ -371,7 +371,7 @@ Partial Public Class DDLHistoryTool
         runShowHistory()
     End Sub
 
-    Private Sub DataGridView1_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles gvHistory.SelectionChanged
+    Private Sub gvHistory_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles gvHistory.SelectionChanged
         showHistoryDDL()
     End Sub
 

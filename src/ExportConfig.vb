@@ -63,7 +63,7 @@ Public Class ExportConfig
 	End Property
 
 
-	Private Sub bttnExport_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+	Private Sub ExportConfig_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
 	End Sub
 
@@ -76,7 +76,7 @@ Public Class ExportConfig
 	''' Enter also runs this, since bttnExport is the AcceptButton. The name is checked before the
 	''' folder, and on any failure DialogResult stays unset so the dialog remains open.
 	''' </summary>
-	Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bttnExport.Click
+	Private Sub bttnExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bttnExport.Click
 		If txtFolder.Text.Length = 0 Then
 			MessageBox.Show("Please enter a name for the export", "Warning", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 		ElseIf txtFolder.Text.IndexOfAny(IO.Path.GetInvalidPathChars()) >= 0 Then

@@ -81,7 +81,7 @@ Public Class MultiPicker
    ''' Each keystroke restarts the 500 ms timer, so filtering runs once typing pauses. The list
    ''' stays disabled until then.
    ''' </summary>
-   Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtSearch.TextChanged
+   Private Sub txtSearch_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtSearch.TextChanged
       chkItems.Enabled = False
       Timer1.Enabled = False
       Timer1.Enabled = True

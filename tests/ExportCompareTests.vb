@@ -68,10 +68,10 @@ CREATE USER reporter WITHOUT LOGIN", db)
         Using dialog As New ExportConfig()
             dialog.ExportPath = Path.GetTempPath()
             dialog.ExportFolder = ""
-            Assert.Equal({"Please enter a name for the export"}, Answering(Sub() Click(dialog, "Button1_Click")))
+            Assert.Equal({"Please enter a name for the export"}, Answering(Sub() Click(dialog, "bttnExport_Click")))
             dialog.ExportFolder = "good"
             dialog.ExportPath = "/nonexistent/folder"
-            Assert.Equal({"Please select a valid directory for the export"}, Answering(Sub() Click(dialog, "Button1_Click")))
+            Assert.Equal({"Please select a valid directory for the export"}, Answering(Sub() Click(dialog, "bttnExport_Click")))
             Assert.Equal(DialogResult.None, dialog.DialogResult)
         End Using
     End Sub
