@@ -10,7 +10,7 @@ Partial Public Class DDLHistoryTool
 #Region "DiffMerge"
     Private Sub diffMerge(ByVal path1 As String, ByVal path2 As String)
         Dim DiffMergePath As String = Common.DiffMergePath
-        Dim its = """" & path1 & """ """ & path2 & """"
+        Dim arguments = """" & path1 & """ """ & path2 & """"
         Try
             If Not IO.File.Exists(DiffMergePath) Then
                 If Windows.Forms.MessageBox.Show("It appears that the DiffMerge application isn't installed or the path isn't configured correctly.  Would you like to configure this now?", "Configure DiffMerge", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.Yes Then
@@ -22,7 +22,7 @@ Partial Public Class DDLHistoryTool
             End If
 
             If IO.File.Exists(DiffMergePath) Then
-                Process.Start(DiffMergePath, its)
+                Process.Start(DiffMergePath, arguments)
             End If
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("Error starting process:" & ex.Message & vbCrLf & vbCrLf & "Please check that DiffMerge is installed and this application is configured with the correct path.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -83,7 +83,7 @@ Partial Public Class DDLHistoryTool
                 Header = "/*" & New String("*"c, 100) & vbCrLf & vbTab & lblClipboard.Text.Replace(vbCrLf, vbCrLf & vbTab) & vbCrLf & New String("*"c, 100) & "*/" & vbCrLf
             End If
             IO.File.WriteAllText(file2, Header & txtCode2.Text, Encoding.Unicode)
-            Dim TheseArguments As String = """" & file1 & """ """ & file2 & """"
+            Dim arguments As String = """" & file1 & """ """ & file2 & """"
             Try
                 If Not IO.File.Exists(DiffMergePath) Then
                     If Windows.Forms.MessageBox.Show("It appears that the DiffMerge application isn't installed or the path isn't configured correctly.  Would you like to configure this now?", "Configure DiffMerge", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.Yes Then
@@ -95,7 +95,7 @@ Partial Public Class DDLHistoryTool
                 End If
 
                 If IO.File.Exists(DiffMergePath) Then
-                    Process.Start(DiffMergePath, TheseArguments)
+                    Process.Start(DiffMergePath, arguments)
                 End If
             Catch ex As Exception
                 MessageBox.Show("Error starting process:" & ex.Message & vbCrLf & vbCrLf & "Please check that DiffMerge is installed and this application is configured with the correct path.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -135,7 +135,7 @@ Partial Public Class DDLHistoryTool
     Private Sub tsbSSMS_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsbSSMS.Click
         If txtCode1.Text.Length > 0 Then
             Dim SSMSArgs As String
-            Dim connBuider As New SqlConnectionStringBuilder(SqlTree1.GetContextConnectionString)
+            Dim connBuilder As New SqlConnectionStringBuilder(SqlTree1.GetContextConnectionString)
             Dim DBName As String
             Dim ServerName As String = SqlTree1.SelectedNode.GetServer.Name
             DBName = SqlTree1.SelectedNode.DatabaseName
@@ -145,14 +145,14 @@ Partial Public Class DDLHistoryTool
             IO.File.WriteAllText(TempFile, txtCode1.Text)
             SSMSArgs = """" & TempFile & """"
 
-            Dim DBServer As String = connBuider.DataSource
+            Dim DBServer As String = connBuilder.DataSource
 
-            SSMSArgs = SSMSArgs & " -S """ & DBServer & """ -d """ & connBuider.InitialCatalog & """"
+            SSMSArgs = SSMSArgs & " -S """ & DBServer & """ -d """ & connBuilder.InitialCatalog & """"
 
-            If connBuider.IntegratedSecurity Then
+            If connBuilder.IntegratedSecurity Then
                 SSMSArgs = SSMSArgs & " -E"
             Else
-                SSMSArgs = SSMSArgs & " -U """ & connBuider.UserID & """ -P """ & connBuider.Password & """"
+                SSMSArgs = SSMSArgs & " -U """ & connBuilder.UserID & """ -P """ & connBuilder.Password & """"
             End If
 
             Process.Start(My.Settings.SSMSPath, SSMSArgs)
@@ -289,15 +289,15 @@ Partial Public Class DDLHistoryTool
             Dim frmXMLDataViewer As New XMLDataViewer
 
             Dim EventID As Integer = gvHistory.Rows(e.RowIndex).DataBoundItem("EventID")
-            Dim CanConnection As SqlConnection = SqlTree1.GetDDLConnection
-            Dim CanCommand As New SqlCommand("zzCodeHistory.EventData_Get", CanConnection)
+            Dim cn As SqlConnection = SqlTree1.GetDDLConnection
+            Dim cmd As New SqlCommand("zzCodeHistory.EventData_Get", cn)
             Dim XMLData As String
-            CanCommand.CommandType = CommandType.StoredProcedure
-            CanCommand.Parameters.AddWithValue("@EventID", EventID)
-            CanCommand.CommandTimeout = My.Settings.CommandTimeOut
-            Using CanConnection
-                CanConnection.Open()
-                XMLData = CanCommand.ExecuteScalar
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.Parameters.AddWithValue("@EventID", EventID)
+            cmd.CommandTimeout = My.Settings.CommandTimeOut
+            Using cn
+                cn.Open()
+                XMLData = cmd.ExecuteScalar
             End Using
 
 

@@ -23,13 +23,13 @@ Public Class EventNotificationSetup
                 lnkEvents.Text = "{custom}"
             End If
 
-            Dim mysb As New Text.StringBuilder
+            Dim sb As New Text.StringBuilder
             ' This sorts the caller's list in place, not a copy.
             _eventtypes.Sort()
             For Each etype In _eventtypes
-                mysb.AppendLine(etype)
+                sb.AppendLine(etype)
             Next
-            ToolTip1.SetToolTip(lnkEvents, mysb.ToString)
+            ToolTip1.SetToolTip(lnkEvents, sb.ToString)
         End Set
     End Property
 

@@ -166,17 +166,17 @@ Public Class ExportDDL
         callback.Begin(count, total)
 
 
-        For Each function1 As UserDefinedFunction In db.UserDefinedFunctions
-            If Not function1.IsEncrypted And Not function1.IsSystemObject Then
+        For Each udf As UserDefinedFunction In db.UserDefinedFunctions
+            If Not udf.IsEncrypted And Not udf.IsSystemObject Then
                 publishable += 1
             End If
         Next
         callback.Begin(count, publishable)
-        For Each function1 As UserDefinedFunction In db.UserDefinedFunctions
+        For Each udf As UserDefinedFunction In db.UserDefinedFunctions
             If callback.IsAborting Then Exit For
-            If Not function1.IsEncrypted And Not function1.IsSystemObject Then
-                Dim scriptText = Common.GetScript(function1)
-                writeFile(function1.Schema & "." & function1.Name & ".sql", path, scriptText)
+            If Not udf.IsEncrypted And Not udf.IsSystemObject Then
+                Dim scriptText = Common.GetScript(udf)
+                writeFile(udf.Schema & "." & udf.Name & ".sql", path, scriptText)
                 If callback.IsAborting Then Exit For
                 count += 1
                 callback.StepTo(count)
@@ -469,11 +469,11 @@ Public Class ExportDDL
         path = System.IO.Path.Combine(exportPath, "Types\XML Schema Collections")
         IO.Directory.CreateDirectory(path)
 
-        For Each xmlSchemaColumns As XmlSchemaCollection In db.XmlSchemaCollections
+        For Each xmlSchemaCollection As XmlSchemaCollection In db.XmlSchemaCollections
             If callback.IsAborting Then Exit Sub
 
-            Dim scriptText = Common.GetScript(xmlSchemaColumns)
-            writeFile(xmlSchemaColumns.Schema & "." & xmlSchemaColumns.Name & ".sql", path, scriptText)
+            Dim scriptText = Common.GetScript(xmlSchemaCollection)
+            writeFile(xmlSchemaCollection.Schema & "." & xmlSchemaCollection.Name & ".sql", path, scriptText)
             If callback.IsAborting Then Exit Sub
             count += 1
             callback.StepTo(count)

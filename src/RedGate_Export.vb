@@ -92,16 +92,16 @@ Public Class RedGate_Export
         ' This blocks the UI thread until the command line exits, so the dialog stays unresponsive
         ' during a long export.
         process.WaitForExit()
-        Dim _exitCode As Integer
-        _exitCode = process.ExitCode
+        Dim exitCode As Integer
+        exitCode = process.ExitCode
         process.Dispose()
 
         ' A zero exit code means success. Any other code becomes an exception that bttnOK_Click
         ' shows, and the dialog stays open.
-        If _exitCode = 0 Then
+        If exitCode = 0 Then
             Exit Sub
         Else
-            Throw New Exception("Error running SQL Compare command line.  Exit Code:" & _exitCode)
+            Throw New Exception("Error running SQL Compare command line.  Exit Code:" & exitCode)
         End If
 
     End Sub

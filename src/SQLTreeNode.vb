@@ -615,11 +615,11 @@ Public Class SQLTreeNode
             Return
         End If
 
-        Dim tmp As SQLTreeNode = GetServerNode()
-        _minAppVersion = tmp.MinAppVersion
+        Dim serverNode As SQLTreeNode = GetServerNode()
+        _minAppVersion = serverNode.MinAppVersion
         ' This must stay after the MinAppVersion read on the line above. That read makes the
         ' server node load its version info, and only then is its _databaseVersion field filled.
-        _databaseVersion = tmp._databaseVersion
+        _databaseVersion = serverNode._databaseVersion
 
 
     End Sub

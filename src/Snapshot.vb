@@ -170,7 +170,7 @@ Public Sub CreateSnapshot(ByVal status As Object)
 
 
             callback.SetText("Generating DDL for aggregates" & nextPart())
-            getAggragateSnapshot()
+            getAggregateSnapshot()
             If callback.IsAborting Then Return
 
             callback.SetText("Generating DDL for users" & nextPart())
@@ -262,7 +262,7 @@ Private Sub getFunctionSnapshot()
     Dim prog As Integer = 0
     Dim progAmt As Integer = 0
 
-    Dim num As Integer = 0
+    Dim count As Integer = 0
 
     db.UserDefinedFunctions.Refresh()
 
@@ -311,10 +311,10 @@ Private Sub getFunctionSnapshot()
             ' stops further work before the count advances.
             If callback.IsAborting Then Exit For
 
-            num = num + 1
+            count = count + 1
 
 
-            callback.StepTo(num)
+            callback.StepTo(count)
 
         End If
 
@@ -323,16 +323,16 @@ Private Sub getFunctionSnapshot()
 
 End Sub
 
-Private Sub getAggragateSnapshot()
+Private Sub getAggregateSnapshot()
 
     db.UserDefinedAggregates.Refresh()
 
     ' No system-object filter applies here, so Count is the step total and every aggregate is
     ' stored.
     Dim total As Integer = db.UserDefinedAggregates.Count
-    Dim num As Integer
+    Dim count As Integer
 
-    num = 0
+    count = 0
 
     callback.Begin(0, total)
 
@@ -350,8 +350,8 @@ Private Sub getAggragateSnapshot()
 
         If callback.IsAborting Then Exit For
 
-        num = num + 1
-        callback.StepTo(num)
+        count = count + 1
+        callback.StepTo(count)
 
     Next
 
@@ -363,7 +363,7 @@ Private Sub getAssemblySnapshot()
 
     Dim prog As Integer = 0
     Dim progAmt As Integer = 0
-    Dim total As Integer
+    Dim count As Integer
 
     For Each assembly As SqlAssembly In db.Assemblies
         If assembly.IsSystemObject = False Then
@@ -374,7 +374,7 @@ Private Sub getAssemblySnapshot()
     callback.Begin(prog, progAmt)
 
 
-    total = 0
+    count = 0
 
 
     Dim objType As String = "ASSEMBLY"
@@ -393,8 +393,8 @@ Private Sub getAssemblySnapshot()
 
             If callback.IsAborting Then Exit For
 
-            total = total + 1
-            callback.StepTo(total)
+            count = count + 1
+            callback.StepTo(count)
 
         End If
 
@@ -409,7 +409,7 @@ Private Sub getDatabaseTriggerSnapshot()
 
     Dim prog As Integer = 0
     Dim progAmt As Integer = 0
-    Dim total As Integer
+    Dim count As Integer
 
     For Each trig As DatabaseDdlTrigger In db.Triggers
         If trig.IsSystemObject = False Then
@@ -418,7 +418,7 @@ Private Sub getDatabaseTriggerSnapshot()
     Next
 
     callback.Begin(prog, progAmt)
-    total = 0
+    count = 0
 
 
     Dim objType As String = "TRIGGER"
@@ -437,8 +437,8 @@ Private Sub getDatabaseTriggerSnapshot()
             insertSnapshotEntry(objType, ObjectType2.NotApplicable, SchemaName, objectName, script)
             If callback.IsAborting Then Exit For
 
-            total = total + 1
-            callback.StepTo(total)
+            count = count + 1
+            callback.StepTo(count)
 
 
         End If
@@ -467,7 +467,7 @@ Private Sub getProcedureSnapshot()
     callback.Begin(prog, progAmt)
 
 
-    Dim total As Integer = 0
+    Dim count As Integer = 0
 
 
     Dim objType As String = "PROCEDURE"
@@ -486,8 +486,8 @@ Private Sub getProcedureSnapshot()
 
             If callback.IsAborting Then Exit For
 
-            total = total + 1
-            callback.StepTo(total)
+            count = count + 1
+            callback.StepTo(count)
 
 
         End If
@@ -516,7 +516,7 @@ Private Sub getViewSnapshot()
 
     callback.Begin(prog, progAmt)
 
-    Dim total As Integer = 0
+    Dim count As Integer = 0
 
 
     Dim objType As String = "VIEW"
@@ -535,8 +535,8 @@ Private Sub getViewSnapshot()
 
             If callback.IsAborting Then Exit For
 
-            total = total + 1
-            callback.StepTo(total)
+            count = count + 1
+            callback.StepTo(count)
 
 
         End If
@@ -565,7 +565,7 @@ Private Sub getTableSnapshot()
 
     callback.Begin(prog, progAmt)
 
-    Dim total As Integer = 0
+    Dim count As Integer = 0
 
     Dim objType As String = "TABLE"
     For Each v As Table In db.Tables
@@ -584,8 +584,8 @@ Private Sub getTableSnapshot()
 
             If callback.IsAborting Then Exit For
 
-            total = total + 1
-            callback.StepTo(total)
+            count = count + 1
+            callback.StepTo(count)
 
 
         End If
@@ -601,9 +601,9 @@ Private Sub getSynonymSnapshot()
     db.Synonyms.Refresh()
 
     Dim total As Integer = db.Synonyms.Count
-    Dim num As Integer
+    Dim count As Integer
 
-    num = 0
+    count = 0
 
     callback.Begin(0, total)
 
@@ -653,8 +653,8 @@ Private Sub getSynonymSnapshot()
 
         If callback.IsAborting Then Exit For
 
-        num = num + 1
-        callback.StepTo(num)
+        count = count + 1
+        callback.StepTo(count)
 
     Next
 
@@ -666,12 +666,12 @@ Private Sub getRoleSnapshot()
     db.Roles.Refresh()
 
     Dim total As Integer = db.Roles.Count
-    Dim num As Integer
+    Dim count As Integer
 
 
     callback.Begin(0, total)
 
-    num = 0
+    count = 0
 
     Dim objType As String = "ROLE"
     Dim objType2 As String = ""
@@ -687,8 +687,8 @@ Private Sub getRoleSnapshot()
 
         If callback.IsAborting Then Exit For
 
-        num = num + 1
-        callback.StepTo(num)
+        count = count + 1
+        callback.StepTo(count)
 
     Next
 
@@ -700,12 +700,12 @@ Private Sub getUserSnapshot()
     db.Users.Refresh()
 
     Dim total As Integer = db.Users.Count
-    Dim num As Integer
+    Dim count As Integer
 
 
     callback.Begin(0, total)
 
-    num = 0
+    count = 0
 
     Dim objType As String
     Dim objType2 As String = ""
@@ -740,8 +740,8 @@ Private Sub getUserSnapshot()
 
         If callback.IsAborting Then Exit For
 
-        num = num + 1
-        callback.StepTo(num)
+        count = count + 1
+        callback.StepTo(count)
 
     Next
 
@@ -753,12 +753,12 @@ Private Sub getSchemaSnapshot()
     db.Schemas.Refresh()
 
     Dim total As Integer = db.Schemas.Count
-    Dim num As Integer
+    Dim count As Integer
 
 
     callback.Begin(0, total)
 
-    num = 0
+    count = 0
 
     Dim objType As String = "SCHEMA"
     Dim objType2 As String = ""
@@ -773,8 +773,8 @@ Private Sub getSchemaSnapshot()
 
         If callback.IsAborting Then Exit For
 
-        num = num + 1
-        callback.StepTo(num)
+        count = count + 1
+        callback.StepTo(count)
 
     Next
 
@@ -785,12 +785,12 @@ Private Sub getApplicationRoleSnapshot()
     db.ApplicationRoles.Refresh()
 
     Dim total As Integer = db.ApplicationRoles.Count
-    Dim num As Integer
+    Dim count As Integer
 
 
     callback.Begin(0, total)
 
-    num = 0
+    count = 0
 
     Dim objType As String = "APPLICATION ROLE"
     Dim objType2 As String = ""
@@ -805,8 +805,8 @@ Private Sub getApplicationRoleSnapshot()
 
         If callback.IsAborting Then Exit For
 
-        num = num + 1
-        callback.StepTo(num)
+        count = count + 1
+        callback.StepTo(count)
 
     Next
 
@@ -818,12 +818,12 @@ Private Sub getUserDefinedDataTypeSnapshot()
     db.UserDefinedDataTypes.Refresh()
 
     Dim total As Integer = db.UserDefinedDataTypes.Count
-    Dim num As Integer
+    Dim count As Integer
 
 
     callback.Begin(0, total)
 
-    num = 0
+    count = 0
 
     Dim objType As String = "TYPE"
 
@@ -841,8 +841,8 @@ Private Sub getUserDefinedDataTypeSnapshot()
 
         If callback.IsAborting Then Exit For
 
-        num = num + 1
-        callback.StepTo(num)
+        count = count + 1
+        callback.StepTo(count)
 
     Next
 
@@ -853,12 +853,12 @@ Private Sub getUserDefinedTableTypeSnapshot()
     db.UserDefinedTableTypes.Refresh()
 
     Dim total As Integer = db.UserDefinedTableTypes.Count
-    Dim num As Integer
+    Dim count As Integer
 
 
     callback.Begin(0, total)
 
-    num = 0
+    count = 0
 
     Dim objType As String = "TYPE"
 
@@ -874,8 +874,8 @@ Private Sub getUserDefinedTableTypeSnapshot()
 
         If callback.IsAborting Then Exit For
 
-        num = num + 1
-        callback.StepTo(num)
+        count = count + 1
+        callback.StepTo(count)
     Next
 End Sub
 
@@ -884,29 +884,29 @@ Private Sub getXMLSchemaCollections()
     db.XmlSchemaCollections.Refresh()
 
     Dim total As Integer = db.XmlSchemaCollections.Count
-    Dim num As Integer
+    Dim count As Integer
 
 
     callback.Begin(0, total)
 
-    num = 0
+    count = 0
 
     Dim objType As String = "XML SCHEMA COLLECTION"
 
-    For Each XscS As XmlSchemaCollection In db.XmlSchemaCollections
+    For Each xmlSchemaCollection As XmlSchemaCollection In db.XmlSchemaCollections
 
         If callback.IsAborting Then Exit For
 
-        Dim script As String = Common.GetScript(XscS)
-        Dim objectName As String = XscS.Name
-        Dim SchemaName As String = XscS.Schema
+        Dim script As String = Common.GetScript(xmlSchemaCollection)
+        Dim objectName As String = xmlSchemaCollection.Name
+        Dim SchemaName As String = xmlSchemaCollection.Schema
 
         insertSnapshotEntry(objType, ObjectType2.NotApplicable, SchemaName, objectName, script)
 
         If callback.IsAborting Then Exit For
 
-        num = num + 1
-        callback.StepTo(num)
+        count = count + 1
+        callback.StepTo(count)
 
     Next
 End Sub
@@ -917,12 +917,12 @@ Private Sub getUserDefinedTypeSnapshot()
     db.UserDefinedTypes.Refresh()
 
     Dim total As Integer = db.UserDefinedTypes.Count
-    Dim num As Integer
+    Dim count As Integer
 
 
     callback.Begin(0, total)
 
-    num = 0
+    count = 0
 
     Dim objType As String = "TYPE"
 
@@ -938,8 +938,8 @@ Private Sub getUserDefinedTypeSnapshot()
 
         If callback.IsAborting Then Exit For
 
-        num = num + 1
-        callback.StepTo(num)
+        count = count + 1
+        callback.StepTo(count)
 
     Next
 
@@ -971,7 +971,7 @@ Private Sub insertSnapshotEntry( _
 
     ' The hash covers the uncompressed UTF-16 bytes of the script, the same bytes that are
     ' compressed below, so two identical definitions always produce equal DDLHash values.
-    Dim hash As Byte() = SHA256_Encrypt(script)
+    Dim hash As Byte() = SHA256_Hash(script)
 
     ' UnicodeEncoding here must match UnCompressString, which decodes with Encoding.Unicode; a
     ' different encoding would make stored scripts read back garbled.
@@ -1042,15 +1042,14 @@ Private Sub insertSnapshot()
 End Sub
 
 ''' <summary>
-''' Returns the 32-byte SHA-256 digest of the UTF-16 bytes of Txt; nothing is encrypted despite the
-''' name.
+''' Returns the 32-byte SHA-256 digest of the UTF-16 bytes of Txt.
 ''' </summary>
-Protected Shared Function SHA256_Encrypt(ByVal Txt As String) As Byte()
+Protected Shared Function SHA256_Hash(ByVal Txt As String) As Byte()
 
-    Dim encryption As SHA256Managed = New SHA256Managed
+    Dim sha256 As SHA256Managed = New SHA256Managed
     Dim u As System.Text.UnicodeEncoding = New System.Text.UnicodeEncoding
 
-    Dim hash() As Byte = encryption.ComputeHash(u.GetBytes(Txt))
+    Dim hash() As Byte = sha256.ComputeHash(u.GetBytes(Txt))
 
     Return hash
 

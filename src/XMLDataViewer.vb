@@ -13,15 +13,15 @@ Public Class XMLDataViewer
         Dim strXSL As New StringReader(My.Resources.XMLStylesheet)
         Dim xslReader As XmlReader = XmlReader.Create(strXSL)
 
-        Dim xlsTrans = New XslCompiledTransform()
-        xlsTrans.Load(xslReader)
+        Dim xslTransform = New XslCompiledTransform()
+        xslTransform.Load(xslReader)
         Dim strHTML As New StringBuilder
         Dim strWrite As XmlWriter = XmlWriter.Create(strHTML)
 
         Try
             ' On failure, loading continues and the browser gets any HTML written before the
             ' error.
-            xlsTrans.Transform(xmlDoc, strWrite)
+            xslTransform.Transform(xmlDoc, strWrite)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
