@@ -286,9 +286,8 @@ Partial Public Class DDLHistoryTool
         sb.AppendFormat(" /ScriptFile:""{0}""", sqlSyncFilePath)
         sb.Append(" /include:identical")      'include identical objects in the report
 
-            Dim proc As New Process
-            ' Start here is Process.Start, through the imported Process type. The object created
-            ' on the line above is replaced.
+            Dim proc As Process
+            ' Start here is Process.Start, through the imported Process type.
             proc = Start(Common.RedgateSQLComparePath, sb.ToString)
             ' Blocks the UI thread until SQL Compare exits.
             proc.WaitForExit()

@@ -252,7 +252,7 @@ Partial Public Class DDLHistoryTool
         Select Case SelectedNode.NodeType
             Case SQLTreeNode.NodeTypes.Database
                 Dim DBName As String = SelectedNode.DatabaseName
-                Dim ServerCnString As String = CType(SelectedNode.GetServer.ConnectionContext, Microsoft.SqlServer.Management.Common.ServerConnection).ConnectionString
+                Dim ServerCnString As String = SelectedNode.GetServer.ConnectionContext.ConnectionString
 
                 Using SnapshotProp As New DDLSnapshot
                     SnapshotProp.SnapshotName = DBName & " (" & Now.ToString("yyyy-MM-dd HH:mm") & ")"

@@ -221,8 +221,7 @@ Public Class ExportDDL
                 publishable += 1
             End If
         Next
-        ' Zero is passed directly here; it has the same value as count at this point.
-        callback.Begin(0, publishable)
+        callback.Begin(count, publishable)
         For Each table As Table In db.Tables
             If callback.IsAborting Then Exit For
             If Not table.IsSystemObject Then
@@ -334,8 +333,7 @@ Public Class ExportDDL
 
         ' The backslash makes a nested folder. CreateDirectory creates Security as well as Roles
         ' if they are missing.
-        Dim folder = "Security\Roles"
-        Dim path = System.IO.Path.Combine(exportPath, folder)
+        Dim path = System.IO.Path.Combine(exportPath, "Security\Roles")
         IO.Directory.CreateDirectory(path)
 
         For Each role As DatabaseRole In db.Roles

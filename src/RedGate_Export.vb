@@ -86,7 +86,7 @@ Public Class RedGate_Export
             Throw New Exception("The export name already exists in the specified path")
         End If
 
-        Dim process As Process = New Process()
+        Dim process As Process
         'Start the process.
         process = Process.Start(RedgateSQLComparePath, params.ToString)
         ' This blocks the UI thread until the command line exits, so the dialog stays unresponsive

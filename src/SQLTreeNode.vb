@@ -4,7 +4,6 @@ Imports System.Data
 Imports System.Data.SqlClient
 
 Imports Microsoft.SqlServer.Management.Smo
-Imports Microsoft.SqlServer.Management.Common
 Imports System.Windows.Forms
 
 
@@ -691,7 +690,6 @@ Public Class SQLTreeNode
 
     Public Function GetServer() As Server
         Dim Node As SQLTreeNode = Me
-        Dim tmp As SQLTreeNode
 
         ' Every node must have a server ancestor. Reaching the root without finding one leaves
         ' Node as Nothing.
@@ -699,9 +697,8 @@ Public Class SQLTreeNode
             Node = CType(Node.Parent, SQLTreeNode)
         End While
 
-        tmp = CType(Node, SQLTreeNode)
         ' A server node's Tag holds its SMO Server.
-        Return CType(tmp.Tag, Server)
+        Return CType(Node.Tag, Server)
     End Function
 
     Public Function GetServerNode() As SQLTreeNode
@@ -748,7 +745,7 @@ Public Class SQLTreeNode
         End While
 
         If Node.NodeType = NodeTypes.Database Then
-            Return CType(Node, SQLTreeNode)
+            Return Node
         End If
 
         Return Nothing
@@ -765,7 +762,7 @@ Public Class SQLTreeNode
         End While
 
         If Node.NodeType = NodeTypes.DDLSnapshotDatabase Then
-            Return CType(Node, SQLTreeNode)
+            Return Node
         End If
 
         Return Nothing
@@ -914,18 +911,12 @@ Public Class SQLTreeNode
     End Property
 
     Public Function GetContextConnection() As SqlConnection
-        Dim connectionString As String = GetContextConnectionString()
-
-        Dim cn As New SqlConnection(connectionString)
-        Return cn
+        Return New SqlConnection(GetContextConnectionString())
 
     End Function
 
     Public Function GetDDLConnection() As SqlConnection
-        Dim connectionString As String = GetDDLConnectionString()
-
-        Dim cn As New SqlConnection(connectionString)
-        Return cn
+        Return New SqlConnection(GetDDLConnectionString())
     End Function
 
     Public Function GetDDLConnectionString() As String
@@ -933,7 +924,7 @@ Public Class SQLTreeNode
 
         ' Copies the SMO connection string into a new builder. Changing the catalog here leaves
         ' the server's own connection context untouched.
-        Dim connStringBuilder As New SqlConnectionStringBuilder(CType(server.ConnectionContext, ConnectionSettings).ConnectionString)
+        Dim connStringBuilder As New SqlConnectionStringBuilder(server.ConnectionContext.ConnectionString)
         ' The DDL connection always targets the CodeHistory database, whichever node it is called
         ' from.
         connStringBuilder.InitialCatalog = "zzCodeHistory"
@@ -945,7 +936,7 @@ Public Class SQLTreeNode
         Dim database As Database = GetDatabase()
         Dim server As Server = GetServer()
 
-        Dim connStringBuilder As New SqlConnectionStringBuilder(CType(server.ConnectionContext, ConnectionSettings).ConnectionString)
+        Dim connStringBuilder As New SqlConnectionStringBuilder(server.ConnectionContext.ConnectionString)
         ' Without a database ancestor, the catalog from the SMO connection string is kept.
         If database IsNot Nothing Then
             connStringBuilder.InitialCatalog = database.Name
@@ -969,7 +960,7 @@ Public Class SQLTreeNode
         Select Case _nodeType
 
             Case NodeTypes.Server
-                ImageIndex = CInt(If(_hasCodeHistoryDB, TreeIconImages.CodeHistoryServer, TreeIconImages.Server))
+                ImageIndex = If(_hasCodeHistoryDB, TreeIconImages.CodeHistoryServer, TreeIconImages.Server)
 
             Case NodeTypes.Database
 
@@ -979,20 +970,20 @@ Public Class SQLTreeNode
                     ' Snapshot and offline states take precedence over the tracking status when
                     ' choosing the icon.
                     If d.IsDatabaseSnapshot Then
-                        ImageIndex = CInt(TreeIconImages.Snapshot)
+                        ImageIndex = TreeIconImages.Snapshot
                     ElseIf Not d.IsAccessible Then
-                        ImageIndex = CInt(TreeIconImages.OfflineDatabase)
+                        ImageIndex = TreeIconImages.OfflineDatabase
                     ElseIf EventTrackingStatus = EventTrackingStates.TrackingDatabase Then
-                        ImageIndex = CInt(TreeIconImages.CodeHistoryDatabase)
+                        ImageIndex = TreeIconImages.CodeHistoryDatabase
                     ElseIf EventTrackingStatus = EventTrackingStates.TrackingServer Then
-                        ImageIndex = CInt(TreeIconImages.ServerCodeHistoryDatabase)
+                        ImageIndex = TreeIconImages.ServerCodeHistoryDatabase
                     ElseIf EventTrackingStatus = EventTrackingStates.Warning Then
                         ImageIndex = TreeIconImages.DatabaseWarning
                     Else
-                        ImageIndex = CInt(TreeIconImages.Database)
+                        ImageIndex = TreeIconImages.Database
                     End If
                 Else
-                    ImageIndex = CInt(TreeIconImages.Database)
+                    ImageIndex = TreeIconImages.Database
                 End If
 
             Case NodeTypes.StoredProcedure,
@@ -1008,20 +999,20 @@ Public Class SQLTreeNode
                 NodeTypes.XMLSchemaCollection,
                 NodeTypes.Type
 
-                ImageIndex = CInt(TreeIconImages.Code)
+                ImageIndex = TreeIconImages.Code
 
             Case NodeTypes.Table
-                ImageIndex = CInt(TreeIconImages.Table)
+                ImageIndex = TreeIconImages.Table
             Case NodeTypes.Index
-                ImageIndex = CInt(TreeIconImages.Index)
+                ImageIndex = TreeIconImages.Index
             Case NodeTypes.RecycleBin
-                ImageIndex = CInt(TreeIconImages.RecycleBin)
+                ImageIndex = TreeIconImages.RecycleBin
             Case NodeTypes.SearchContainer
                 ImageIndex = TreeIconImages.Search
             Case NodeTypes.View
-                ImageIndex = CInt(TreeIconImages.View)
+                ImageIndex = TreeIconImages.View
             Case NodeTypes.Login
-                ImageIndex = CInt(TreeIconImages.Login)
+                ImageIndex = TreeIconImages.Login
             Case NodeTypes.Synonym
                 ImageIndex = TreeIconImages.Synonym
             Case NodeTypes.Assembly, NodeTypes.DeletedAssembly
@@ -1037,7 +1028,7 @@ Public Class SQLTreeNode
             Case NodeTypes.ApplicationRole
                 ImageIndex = TreeIconImages.Role
             Case Else
-                ImageIndex = CInt(TreeIconImages.Folder)
+                ImageIndex = TreeIconImages.Folder
 
         End Select
 
@@ -1067,7 +1058,6 @@ Public Class SQLTreeNode
         Me.NodeType = nodeType
         Me.ObjectName = ObjectName
         Me.SchemaName = SchemaName
-        Me.IsLiveObject = Me.IsLiveObject
     End Sub
 
     Public Sub New(ByVal text As String, ByVal nodeType As NodeTypes, ByVal tag As Object, ByVal SnapshotID As Integer)
@@ -1075,7 +1065,6 @@ Public Class SQLTreeNode
         Me.Tag = tag
         ' Tag must be set before NodeType for the same icon reason.
         Me.NodeType = nodeType
-        Me.IsLiveObject = Me.IsLiveObject
         Me.SnapshotID = SnapshotID
     End Sub
 
@@ -1084,7 +1073,6 @@ Public Class SQLTreeNode
         Me.Tag = tag
         ' Tag must be set before NodeType for the same icon reason.
         Me.NodeType = nodeType
-        Me.IsLiveObject = Me.IsLiveObject
     End Sub
 
     ''' <summary>

@@ -53,9 +53,7 @@ Public Class SetupWizard
 
     Private Function getInstallSQL() As String
 
-        Dim script As String = My.Resources.Resources.InstallScript
-
-        Return script
+        Return My.Resources.Resources.InstallScript
 
     End Function
 
@@ -96,15 +94,13 @@ Public Class SetupWizard
 
             _server.ConnectionContext.ExecuteNonQuery(createDB)
 
-            createDB = getInstallSQL()
-
             ' Refresh so the database just created is in the collection; without it the lookup
             ' below can return Nothing.
             _server.Databases.Refresh()
             ' This name must match the one hard-coded in GetCreateDB; the name box on the form is
             ' disabled and never read.
             Dim db As Database = _server.Databases("zzCodeHistory")
-            db.ExecuteNonQuery(createDB)
+            db.ExecuteNonQuery(getInstallSQL())
 
             MessageBox.Show("Database created successfully", My.Application.Info.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
 

@@ -250,10 +250,8 @@ Private Function nextPart() As String
 
     currentPart = currentPart + 1
 
-    ' For currentPart 3 and totalParts 15 this gives " (3 of 15) ...".
-    Dim m As String = String.Format(" ({0} of {1}) ...", currentPart, totalParts)
-
-    Return m
+    ' For currentPart 3 and totalParts 17 this gives " (3 of 17) ...".
+    Return String.Format(" ({0} of {1}) ...", currentPart, totalParts)
 
 End Function
 
@@ -1049,9 +1047,7 @@ Protected Shared Function SHA256_Hash(ByVal Txt As String) As Byte()
     Dim sha256 As SHA256Managed = New SHA256Managed
     Dim u As System.Text.UnicodeEncoding = New System.Text.UnicodeEncoding
 
-    Dim hash() As Byte = sha256.ComputeHash(u.GetBytes(Txt))
-
-    Return hash
+    Return sha256.ComputeHash(u.GetBytes(Txt))
 
 End Function
 
