@@ -285,7 +285,7 @@ Partial Public Class DDLHistoryTool
     Private Sub gvHistory_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles gvHistory.CellContentClick
 
 
-        If e.ColumnIndex = 8 And e.RowIndex > -1 Then
+        If e.ColumnIndex = XMLEventData.Index And e.RowIndex > -1 Then
             Dim frmXMLDataViewer As New XMLDataViewer
 
             Dim EventID As Integer = gvHistory.Rows(e.RowIndex).DataBoundItem("EventID")
@@ -308,37 +308,37 @@ Partial Public Class DDLHistoryTool
 
     Private Sub gvHistory_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles gvHistory.CellDoubleClick
         If e.RowIndex > -1 Then
-            If e.ColumnIndex = 7 Then
+            If e.ColumnIndex = ObjectName.Index Then
                 filter.Objects.SetSingleValue(gvHistory.Rows(e.RowIndex).DataBoundItem("ObjectName"))
                 filter.PageNumber = 1
                 showHistory()
             End If
-            If e.ColumnIndex = 6 Then
+            If e.ColumnIndex = SchemaName.Index Then
                 filter.Schemas.SetSingleValue(gvHistory.Rows(e.RowIndex).DataBoundItem("SchemaName"))
                 filter.PageNumber = 1
                 showHistory()
             End If
-            If e.ColumnIndex = 5 Then
+            If e.ColumnIndex = ObjectType.Index Then
                 filter.ObjectTypes.SetSingleValue(gvHistory.Rows(e.RowIndex).DataBoundItem("ObjectType"))
                 filter.PageNumber = 1
                 showHistory()
             End If
-            If e.ColumnIndex = 4 Then
+            If e.ColumnIndex = EventType.Index Then
                 filter.EventTypes.SetSingleValue(gvHistory.Rows(e.RowIndex).DataBoundItem("EventType"))
                 filter.PageNumber = 1
                 showHistory()
             End If
-            If e.ColumnIndex = 3 Then
+            If e.ColumnIndex = LoginName.Index Then
                 filter.Logins.SetSingleValue(gvHistory.Rows(e.RowIndex).DataBoundItem("LoginName"))
                 filter.PageNumber = 1
                 showHistory()
             End If
-            If e.ColumnIndex = 1 Then
+            If e.ColumnIndex = ServerName.Index Then
                 filter.Servers.SetSingleValue(gvHistory.Rows(e.RowIndex).DataBoundItem("ServerName"))
                 filter.PageNumber = 1
                 showHistory()
             End If
-            If e.ColumnIndex = 2 Then
+            If e.ColumnIndex = DatabaseName.Index Then
                 filter.Databases.SetSingleValue(gvHistory.Rows(e.RowIndex).DataBoundItem("DatabaseName"))
                 filter.PageNumber = 1
                 showHistory()

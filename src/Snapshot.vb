@@ -1069,8 +1069,8 @@ End Function
 Public Shared Function Compress(ByVal bytes() As Byte) As Byte()
 
     Dim ms As New MemoryStream
-    ' Level 9 is maximum compression, with a 131072-byte (128 KB) working buffer.
-    Dim stream As New ICSharpCode.SharpZipLib.Zip.Compression.Streams.DeflaterOutputStream(ms, New ICSharpCode.SharpZipLib.Zip.Compression.Deflater(9), 131072)
+    ' Maximum compression, with a 131072-byte (128 KB) working buffer.
+    Dim stream As New ICSharpCode.SharpZipLib.Zip.Compression.Streams.DeflaterOutputStream(ms, New ICSharpCode.SharpZipLib.Zip.Compression.Deflater(ICSharpCode.SharpZipLib.Zip.Compression.Deflater.BEST_COMPRESSION), 131072)
 
     stream.Write(bytes, 0, bytes.Length)
     ' Close finishes the deflate stream and writes its last block; reading ms before this would
