@@ -264,11 +264,11 @@ Private Sub getFunctionSnapshot()
 
     db.UserDefinedFunctions.Refresh()
 
-    ' The first pass counts only non-system functions, matching the loop below, which steps only
+    ' The first pass counts only non-system, unencrypted functions, matching the loop below, which steps only
     ' for those; the bar therefore ends exactly at progAmt.
     For Each udf As UserDefinedFunction In db.UserDefinedFunctions
 
-        If udf.IsSystemObject = False Then
+        If udf.IsSystemObject = False And udf.IsEncrypted = False Then
             progAmt += 1
         End If
     Next
@@ -282,7 +282,7 @@ Private Sub getFunctionSnapshot()
 
         If callback.IsAborting Then Exit For
 
-        If udf.IsSystemObject = False Then
+        If udf.IsSystemObject = False And udf.IsEncrypted = False Then
 
             ' The function kind is stored as the ObjectType2 subtype, while ObjectType stays
             ' "FUNCTION" for all three.
@@ -410,7 +410,7 @@ Private Sub getDatabaseTriggerSnapshot()
     Dim count As Integer
 
     For Each trig As DatabaseDdlTrigger In db.Triggers
-        If trig.IsSystemObject = False Then
+        If trig.IsSystemObject = False And trig.IsEncrypted = False Then
             progAmt += 1
         End If
     Next
@@ -422,7 +422,7 @@ Private Sub getDatabaseTriggerSnapshot()
     Dim objType As String = "TRIGGER"
     For Each trig As DatabaseDdlTrigger In db.Triggers
 
-        If trig.IsSystemObject = False Then
+        If trig.IsSystemObject = False And trig.IsEncrypted = False Then
 
 
             If callback.IsAborting Then Exit For
@@ -455,7 +455,7 @@ Private Sub getProcedureSnapshot()
 
     For Each p As StoredProcedure In db.StoredProcedures
 
-        If p.IsSystemObject = False Then
+        If p.IsSystemObject = False And p.IsEncrypted = False Then
             progAmt += 1
         End If
 
@@ -473,7 +473,7 @@ Private Sub getProcedureSnapshot()
 
         If callback.IsAborting Then Exit For
 
-        If p.IsSystemObject = False Then
+        If p.IsSystemObject = False And p.IsEncrypted = False Then
 
             Dim script As String = Common.GetScript(p)
             Dim objectName As String = p.Name
@@ -504,7 +504,7 @@ Private Sub getViewSnapshot()
 
     For Each v As View In db.Views
 
-        If v.IsSystemObject = False Then
+        If v.IsSystemObject = False And v.IsEncrypted = False Then
 
             progAmt += 1
         End If
@@ -522,7 +522,7 @@ Private Sub getViewSnapshot()
 
         If callback.IsAborting Then Exit For
 
-        If v.IsSystemObject = False Then
+        If v.IsSystemObject = False And v.IsEncrypted = False Then
 
             Dim script As String = Common.GetScript(v)
             Dim objectName As String = v.Name

@@ -86,6 +86,16 @@ CREATE TRIGGER NoDrops ON DATABASE FOR DROP_TABLE AS PRINT 'no'")
     End Sub
 
     <Fact>
+    Public Sub CreateSnapshot_LeavesOutEncryptedViewsAndProcedures()
+        server.Run("CREATE VIEW dbo.vSecret WITH ENCRYPTION AS SELECT OrderID FROM sales.Orders
+GO
+CREATE PROCEDURE dbo.SecretProc WITH ENCRYPTION AS SELECT 1", "Shop")
+        Dim id = Snapshot("First")
+        Assert.Equal(2, server.Scalar("SELECT COUNT(*) FROM zzCodeHistory.SnapshotObjects WHERE SnapshotID = " & id & " AND ObjectName IN ('BigOrders', 'GetOrders')", "zzCodeHistory"))
+        Assert.Equal(0, server.Scalar("SELECT COUNT(*) FROM zzCodeHistory.SnapshotObjects WHERE ObjectName IN ('vSecret', 'SecretProc')", "zzCodeHistory"))
+    End Sub
+
+    <Fact>
     Public Sub SnapshotTree_ShowsFoldersObjectsWithStoredDDLAndTheReport()
         AppSettings.SchemaFolderMinObjectCount = 1
         server.Run("CREATE PROCEDURE sales.Totals AS SELECT 1", "Shop")
