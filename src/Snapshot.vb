@@ -264,8 +264,8 @@ Private Sub getFunctionSnapshot()
 
     db.UserDefinedFunctions.Refresh()
 
-    ' The first pass counts only non-system, unencrypted functions, matching the loop below, which steps only
-    ' for those; the bar therefore ends exactly at progAmt.
+    ' The first pass counts only non-system, unencrypted functions, matching the loop below,
+    ' which steps only for those; the bar therefore ends exactly at progAmt.
     For Each udf As UserDefinedFunction In db.UserDefinedFunctions
 
         If udf.IsSystemObject = False And udf.IsEncrypted = False Then
